@@ -46,26 +46,26 @@ Public Class ExtensionPeticion
 
     'Funcio que aconsegueix informacio necessaria de la vista actual del document obert
     Private Sub GetActualViewExtent(ByRef XMin As Double, ByRef YMin As Double, ByRef XMax As Double, ByRef YMax As Double, ByRef largura As Integer, ByRef altura As Integer, ByRef viewsize As Double)
-        Dim viewctr As Autodesk.AutoCAD.Geometry.Point3d 'Centre actual de la vista
-        Dim ss As Autodesk.AutoCAD.Geometry.Point2d = Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") 'Obtenir quantGeoid es pixels de trama
+        Dim viewctr As ZwSoft.ZwCAD.Geometry.Point3d 'Centre actual de la vista
+        Dim ss As ZwSoft.ZwCAD.Geometry.Point2d = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") 'Obtenir quantGeoid es pixels de trama
 
         ' In a layout, the extent comes from the current viewport's centre and height; in model
         ' space it comes from VIEWCTR and VIEWSIZE.
-        If Not String.Equals(Autodesk.AutoCAD.DatabaseServices.LayoutManager.Current.CurrentLayout, "model", StringComparison.InvariantCultureIgnoreCase) Then
-            Using tr As Autodesk.AutoCAD.DatabaseServices.Transaction = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction() 'Iniciar un nou entorn de trasnferencia de dades  
-                If Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("CVPORT") = 1 Then
-                    Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.SwitchToModelSpace()
+        If Not String.Equals(ZwSoft.ZwCAD.DatabaseServices.LayoutManager.Current.CurrentLayout, "model", StringComparison.InvariantCultureIgnoreCase) Then
+            Using tr As ZwSoft.ZwCAD.DatabaseServices.Transaction = ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction() 'Iniciar un nou entorn de trasnferencia de dades  
+                If ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("CVPORT") = 1 Then
+                    ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.SwitchToModelSpace()
                 End If
-                Dim vpid As Autodesk.AutoCAD.DatabaseServices.ObjectId = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database.PaperSpaceVportId
-                Dim vp As Autodesk.AutoCAD.DatabaseServices.Viewport = TryCast(tr.GetObject(Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.CurrentViewportObjectId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead), Autodesk.AutoCAD.DatabaseServices.Viewport)
-                viewctr = New Autodesk.AutoCAD.Geometry.Point3d(vp.ViewCenter.X, vp.ViewCenter.Y, 0)
-                ss = Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE")
+                Dim vpid As ZwSoft.ZwCAD.DatabaseServices.ObjectId = ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database.PaperSpaceVportId
+                Dim vp As ZwSoft.ZwCAD.DatabaseServices.Viewport = TryCast(tr.GetObject(ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.CurrentViewportObjectId, ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead), ZwSoft.ZwCAD.DatabaseServices.Viewport)
+                viewctr = New ZwSoft.ZwCAD.Geometry.Point3d(vp.ViewCenter.X, vp.ViewCenter.Y, 0)
+                ss = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE")
                 viewsize = vp.ViewHeight
             End Using
         Else
-            viewsize = Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("VIEWSIZE") 'Alçada de la finestra en metres
-            viewctr = Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("VIEWCTR") 'Centre actual de la vista
-            ss = Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") 'Obtenir quantGeoid es pixels de trama
+            viewsize = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("VIEWSIZE") 'Alçada de la finestra en metres
+            viewctr = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("VIEWCTR") 'Centre actual de la vista
+            ss = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") 'Obtenir quantGeoid es pixels de trama
 
         End If
 

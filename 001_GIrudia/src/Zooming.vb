@@ -1,10 +1,10 @@
-Imports Autodesk.AutoCAD.DatabaseServices
+Imports ZwSoft.ZwCAD.DatabaseServices
 
 Public Class Zooming
 
     Public Shared Sub ZoomWindow(ByVal XMin As Double, ByVal YMin As Double, ByVal XMax As Double, ByVal YMax As Double)
-        Dim pt1 As New Autodesk.AutoCAD.Geometry.Point2d(XMin, YMin)
-        Dim pt2 As New Autodesk.AutoCAD.Geometry.Point2d(XMax, YMax)
+        Dim pt1 As New ZwSoft.ZwCAD.Geometry.Point2d(XMin, YMin)
+        Dim pt2 As New ZwSoft.ZwCAD.Geometry.Point2d(XMax, YMax)
         Dim acView As New ViewTableRecord
         acView.CenterPoint = pt1 + (pt2 - pt1) / 2
         acView.Height = pt2.Y - pt1.Y
@@ -12,11 +12,11 @@ Public Class Zooming
         ' In a layout on paper space, switches into the viewport first so the new view applies to
         ' model space and not to the sheet.
         If Not String.Equals(LayoutManager.Current.CurrentLayout, "model", StringComparison.InvariantCultureIgnoreCase) Then
-            If Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("CVPORT") = 1 Then
-                Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.SwitchToModelSpace()
+            If ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("CVPORT") = 1 Then
+                ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.SwitchToModelSpace()
             End If
         End If
-        Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.SetCurrentView(acView)
+        ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.SetCurrentView(acView)
     End Sub
 
     ''' <summary>
@@ -24,9 +24,9 @@ Public Class Zooming
     ''' VIEWSIZE 100 on a 1600 x 800 screen gives width 200, so the window is X ± 100, Y ± 50.
     ''' </summary>
     Public Shared Sub Center(ByVal X As Double, ByVal Y As Double)
-        Dim viewctr As Autodesk.AutoCAD.Geometry.Point3d = Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("VIEWCTR") 'Centre actual de la vista
-        Dim ss As Autodesk.AutoCAD.Geometry.Point2d = Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") 'Obtenir quantGeoid es pixels de trama
-        Dim viewsize As Double = Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("VIEWSIZE") 'Alçada de la finestra en metres
+        Dim viewctr As ZwSoft.ZwCAD.Geometry.Point3d = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("VIEWCTR") 'Centre actual de la vista
+        Dim ss As ZwSoft.ZwCAD.Geometry.Point2d = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") 'Obtenir quantGeoid es pixels de trama
+        Dim viewsize As Double = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("VIEWSIZE") 'Alçada de la finestra en metres
 
         'Calcular la amplada de la finestra en metres
         Dim w = viewsize * ss.X / ss.Y

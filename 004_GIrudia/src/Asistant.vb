@@ -103,7 +103,7 @@ Public Class Asistant
     Private Sub btnConnect_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnConnect.Click
         Dim Proxy As OgcConnector.ProxySettings = Nothing
         If Config.UseProxy Then
-            Proxy = New ProxySettings
+            Proxy = New OgcConnector.ProxySettings
             Proxy.Enable = Me.cbProxy.Checked
             Proxy.Server = Config.ProxyServer
             Proxy.Port = Config.ProxyPort

@@ -1,4 +1,6 @@
 Module GenericFunctions
+    ''' <summary>Escape, sent to the CAD command line to cancel the running command.</summary>
+    Friend Const vbEsc As String = ChrW(27)
     Friend Enum CADKind
         ARX = 1
         BRX = 2

@@ -53,7 +53,7 @@ Partial Class WMTSAsistant
         Me.Label6 = New System.Windows.Forms.Label()
         Me.btCancel1 = New System.Windows.Forms.Button()
         Me.TabPage2 = New System.Windows.Forms.TabPage()
-        Me.rblLayersList = New G_Irudia.RadioButtonList()
+        Me.rblLayersList = New Global.G_Irudia.RadioButtonList()
         Me.btNext2 = New System.Windows.Forms.Button()
         Me.btCancel2 = New System.Windows.Forms.Button()
         Me.cbSRS = New System.Windows.Forms.ComboBox()
@@ -582,5 +582,5 @@ Partial Class WMTSAsistant
     Friend WithEvents Label12 As System.Windows.Forms.Label
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents cbProxy As System.Windows.Forms.CheckBox
-    Friend WithEvents rblLayersList As G_Irudia.RadioButtonList
+    Friend WithEvents rblLayersList As Global.G_Irudia.RadioButtonList
 End Class

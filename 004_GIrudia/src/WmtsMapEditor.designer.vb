@@ -32,7 +32,7 @@ Partial Class WMTSMapEditor
         Me.Label13 = New System.Windows.Forms.Label()
         Me.Label12 = New System.Windows.Forms.Label()
         Me.Label1 = New System.Windows.Forms.Label()
-        Me.rblLayersList = New G_Irudia.RadioButtonList()
+        Me.rblLayersList = New Global.G_Irudia.RadioButtonList()
         Me.SuspendLayout()
         '
         'btNext2
