@@ -10,6 +10,6 @@ runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 cd tests/bin/Debug
 export MONO_IOMAP=all
 if [ -z "$DISPLAY" ]; then
-  exec xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" Tests.dll -parallel none "$@"
+  exec xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" Tests.dll -parallel none -noshadow "$@"
 fi
-exec mono "$runner" Tests.dll -parallel none "$@"
+exec mono "$runner" Tests.dll -parallel none -noshadow "$@"

@@ -20,7 +20,7 @@ Public Class LIDARControl
     ''' row index equals the cbSRS item index.
     ''' </summary>
     Dim SRSs(2, 1) As String
-    Dim ModeloLIDAR As ObtenerCota.ModeloLidar = ObtenerCota.ModeloLidar.MDE2
+    Dim ModeloLIDAR As ObtenerCota.ModeloLidar = ObtenerCota.ModeloLidar.Suelo
     Dim TipoSRS As ObtenerCota.TipoSRS
     Dim getting As Boolean
 
@@ -78,9 +78,9 @@ Public Class LIDARControl
         ' acting only on the checked one avoids a second lookup.
         If rb.Checked Then
             If Me.rbVuelo.Checked Then
-                ModeloLIDAR = ObtenerCota.ModeloLidar.MDE2
+                ModeloLIDAR = ObtenerCota.ModeloLidar.Vuelo
             Else
-                ModeloLIDAR = ObtenerCota.ModeloLidar.MDS2
+                ModeloLIDAR = ObtenerCota.ModeloLidar.Suelo
             End If
 
             ' tbCota is cleared whenever X, Y or SRS change, so a non-empty height means the
@@ -110,12 +110,12 @@ Public Class LIDARControl
 
     Private Sub cbSRS_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cbSRS.SelectedIndexChanged
         Select Case Me.SRSs(Me.cbSRS.SelectedIndex, 0)
-            Case "23030" : TipoSRS = ObtenerCota.TipoSRS.ED50
-            Case "25830" : TipoSRS = ObtenerCota.TipoSRS.ETRS89
-            Case "4326" : TipoSRS = ObtenerCota.TipoSRS.WGS84
-            Case "900913" : TipoSRS = ObtenerCota.TipoSRS.GMAP
+            Case "23030" : TipoSRS = ObtenerCota.TipoSRS.EPSG23030
+            Case "25830" : TipoSRS = ObtenerCota.TipoSRS.EPSG25830
+            Case "4326" : TipoSRS = ObtenerCota.TipoSRS.EPSG4326
+            Case "900913" : TipoSRS = ObtenerCota.TipoSRS.EPSG900913
         End Select
-        If TipoSRS = ObtenerCota.TipoSRS.WGS84 Then
+        If TipoSRS = ObtenerCota.TipoSRS.EPSG4326 Then
             Me.lbX.Text = ConfigLoader.Config.Lang.getText4Key("SearchCoordinates.Longitude")
             Me.lbY.Text = ConfigLoader.Config.Lang.getText4Key("SearchCoordinates.Latitude")
         Else
@@ -165,7 +165,7 @@ Public Class LIDARControl
         Next
 
         'Get coordinates from the user
-        Dim cspt As CSTransform.CSPoint = G_Irudia.GetPoint.getPoint(ConfigLoader.Config.Lang.getText4Key("LIDAR.SelectPoint"))
+        Dim cspt As CSTransform.CSPoint = Global.G_Irudia.GetPoint.getPoint(ConfigLoader.Config.Lang.getText4Key("LIDAR.SelectPoint"))
 
         'Transform to current TM
         If TipoSRS.ToString.IndexOf(CStr(cspt.SRID)) < 0 Then
@@ -181,7 +181,7 @@ Public Class LIDARControl
 
         'Set coordinates in the textboxes
         If cspt.Y <> 0 Then
-            If TipoSRS = ObtenerCota.TipoSRS.WGS84 Then
+            If TipoSRS = ObtenerCota.TipoSRS.EPSG4326 Then
                 Me.tbX.Text = CStr(cspt.X)
                 Me.tbY.Text = CStr(cspt.Y)
             Else
@@ -212,15 +212,15 @@ Public Class LIDARControl
             Else
                 Try
                     'Get height
-                    Me.tbCota.Text = ObtenerCota.ObtenerCota(PunComa(Me.tbX.Text), PunComa(Me.tbY.Text), CStr(cbTipoCota.SelectedValue), Me.TipoSRS, Me.ModeloLIDAR, CStr(dupYear.SelectedItem)).ToString(".00", CultureInfo.InvariantCulture)
+                    Me.tbCota.Text = ObtenerCota.getCota(PunComa(Me.tbX.Text), PunComa(Me.tbY.Text), CStr(cbTipoCota.SelectedValue), Me.TipoSRS, Me.ModeloLIDAR, CStr(dupYear.SelectedItem)).ToString(".00", CultureInfo.InvariantCulture)
                     'Draw marking lines
-                    If TipoSRS = ObtenerCota.TipoSRS.WGS84 Then
+                    If TipoSRS = ObtenerCota.TipoSRS.EPSG4326 Then
                         Dim SRSLidar As String = ""
                         Select Case TipoSRS
-                            Case ObtenerCota.TipoSRS.ED50 : SRSLidar &= "EPSG:23030"
-                            Case ObtenerCota.TipoSRS.ETRS89 : SRSLidar &= "EPSG:25830"
-                            Case ObtenerCota.TipoSRS.WGS84 : SRSLidar &= "EPSG:4326"
-                            Case ObtenerCota.TipoSRS.GMAP : SRSLidar &= "EPSG:900913"
+                            Case ObtenerCota.TipoSRS.EPSG23030 : SRSLidar &= "EPSG:23030"
+                            Case ObtenerCota.TipoSRS.EPSG25830 : SRSLidar &= "EPSG:25830"
+                            Case ObtenerCota.TipoSRS.EPSG4326 : SRSLidar &= "EPSG:4326"
+                            Case ObtenerCota.TipoSRS.EPSG900913 : SRSLidar &= "EPSG:900913"
                             Case Else : Throw New LidarException(ConfigLoader.Config.Lang.getText4Key("LIDAR.BadSRS"), Nothing)
                         End Select
                         Dim cspLidar As CSPoint = New CSPoint(PunComa(Me.tbX.Text), PunComa(Me.tbY.Text), SRSLidar).TransformToCS("EPSG:25830")
