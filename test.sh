@@ -2,10 +2,8 @@
 # Builds every project of G-Irudia and runs the tests under Mono (and Xvfb when there is no display).
 set -eo pipefail
 cd "$(dirname "$0")"
-dotnet build G-Irudia.slnx -nologo -v q -clp:ErrorsOnly
-if [ -f stubs/user32/user32.c ]; then
-  gcc -shared -fPIC -O2 -o stubs/user32/libuser32.so stubs/user32/user32.c -lX11
-fi
+./build.sh
+export PATH="$PWD/stubs/desktop:$PATH"
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 cd tests/bin/Debug
 export MONO_IOMAP=all

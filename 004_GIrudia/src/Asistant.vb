@@ -159,7 +159,8 @@ Public Class Asistant
     ''' Entering the tab, by Next or by clicking its header, rebuilds the tree and the combos, so
     ''' any earlier layer checks are lost.
     ''' </summary>
-    Private Sub TabPage2_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabPage2.Enter
+    Private Sub TabPage2_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles tcAsistant.SelectedIndexChanged
+        If tcAsistant.SelectedTab IsNot TabPage2 Then Exit Sub
         Me.btnConnect_Click(Nothing, Nothing)
         If Not IsNothing(Me.CurConn) Then
             loadLayersTree()

@@ -517,7 +517,7 @@ Public Class MapGettingFunctions
                 format = CType(map, OGCMaps.TMS).tileSource.Schema.Format
             End If
         End If
-        Dim RasterFile As String = ruta & "\" & tileName & "." & format
+        Dim RasterFile As String = Path.Combine(ruta, tileName & "." & format)
         'SI el archivo no existe vamos a bajarlo
         If Not File.Exists(RasterFile) Then
             Dim myUrl As String = String.Empty

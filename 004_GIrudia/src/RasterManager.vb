@@ -87,7 +87,7 @@ Public Class RasterManager
                 Dim imgId As ObjectId = RasterImageDef.GetImageDictionary(db)
                 If Not imgId.IsNull Then
                     Dim dict As DBDictionary = TryCast(tr.GetObject(imgId, OpenMode.ForRead), DBDictionary)
-                    If dict.Contains(RasterName) Then
+                    If dict.Contains(Aplicacion.ConfigLoader.Config.AppName & "_" & RasterName) Then
                         bFind = True
                     End If
                 End If

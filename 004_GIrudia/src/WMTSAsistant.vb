@@ -136,7 +136,8 @@ Public Class WMTSAsistant
     ''' <summary>
     ''' Entering by the tab header also connects, and the layers are reloaded on every entry.
     ''' </summary>
-    Private Sub TabPage2_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabPage2.Enter
+    Private Sub TabPage2_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles tcAsistant.SelectedIndexChanged
+        If tcAsistant.SelectedTab IsNot TabPage2 Then Exit Sub
         btnConnect_Click(Nothing, Nothing)
         If Not IsNothing(CurConn) Then
             loadLayers()

@@ -110,6 +110,8 @@ Public Class ctlIdentificationsManager
             Catch ex As Exception
                 newIdentificationButton.ImageKey = "noicon"
             End Try
+            ' The same image by index: Mono's WinForms draws a button's list image by index only.
+            newIdentificationButton.ImageIndex = ilIcons.Images.IndexOfKey(newIdentificationButton.ImageKey)
             Try
                 ' If there is no title for the active language, the lookup throws and the ID is
                 ' shown instead.

@@ -73,9 +73,7 @@ Public Class ctlTerrainProfile
                             jigger.AddDummyVertex()
                             res = ed.Drag(jigger)
                         Else
-                            ' Reaching the maximum finishes the line like Enter does: the trailing
-                            ' dragged vertex is dropped before the points are sent.
-                            jigger.RemoveLastVertex()
+                            ' Reaching the maximum finishes the line: the point just given is the last vertex.
                             Dim points As List(Of CSTransform.CSPoint) = jigger.Points
                             lbCounter.Text = String.Format(Config.Lang.getText4Key(lbCounter.Tag.ToString), jigger.NumPoints, Config.TerrainProfileMaxVertex)
                             LaunchProfile(jigger.Points)

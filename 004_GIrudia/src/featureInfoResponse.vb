@@ -89,6 +89,8 @@ Public Class featureInfoResponse
                 ' Keeps the load from fetching external DTDs or entities.
                 xmlDoc.XmlResolver = Nothing
                 xmlDoc.Load(sr)
+                ' Frees the connection for the next request (at most two per host stay open).
+                resp.Close()
                 ' The last child is the root element, since an XML declaration would come first.
                 If xmlDoc.ChildNodes(xmlDoc.ChildNodes.Count - 1).Name.ToLower = "serviceexceptionreport" Then
                     'Salir, el mensaje informa que el servidor nos envía un error

@@ -84,12 +84,6 @@ namespace OxyPlot.WindowsForms
         private void DrawTracker(Graphics g)
         {
             var p = tracker.Position;
-            var ext = tracker.LineExtents;
-            using (var pen = new Pen(Color.Gray) { DashStyle = System.Drawing.Drawing2D.DashStyle.Dash })
-            {
-                g.DrawLine(pen, (float)ext.Left, (float)p.Y, (float)ext.Right, (float)p.Y);
-                g.DrawLine(pen, (float)p.X, (float)ext.Top, (float)p.X, (float)ext.Bottom);
-            }
             if (string.IsNullOrEmpty(tracker.Text)) return;
             var size = g.MeasureString(tracker.Text, Font);
             // The box sits above right of the point, and flips to stay inside the control.

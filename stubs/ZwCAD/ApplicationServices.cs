@@ -111,11 +111,12 @@ namespace ZwSoft.ZwCAD.ApplicationServices
 
         public DocumentLock LockDocument() => new DocumentLock();
 
-        // Esc cancels the prompt waiting for input (and does nothing when none waits); any other text is typed after it.
+        // Esc cancels the prompt waiting for input (and does nothing when none waits, or when an Esc already waits to
+        // cancel it); any other text is typed after it.
         public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand)
         {
             var rest = command.TrimStart(Host.Esc[0]);
-            if (rest.Length < command.Length && Host.Waiting > 0) Host.Answers.Enqueue(Host.Esc);
+            if (rest.Length < command.Length && Host.Waiting > 0 && !Host.Answers.Contains(Host.Esc)) Host.Answers.Enqueue(Host.Esc);
             if (rest.Trim() != "") Host.Input.Enqueue(rest.Trim());
         }
 

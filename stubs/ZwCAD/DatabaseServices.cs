@@ -67,7 +67,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         internal Database(Document doc)
         {
             Doc = doc;
-            TransactionManager = new TransactionManager();
+            TransactionManager = new TransactionManager(this);
             foreach (var o in new DBObject[] { Nod, Blocks, Model, Model.Order, Vport }) o.Db = this;
             Blocks.Records[BlockTableRecord.ModelSpace] = Model.ObjectId;
         }
@@ -78,13 +78,25 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public TransactionManager TransactionManager { get; }
         internal void Record(Action undo) => TransactionManager.Record(undo);
 
+        // Once erasing image definitions is final, their images and the image entities showing them are dropped.
+        internal void Purge()
+        {
+            foreach (var img in Model.Entities.OfType<RasterImage>().Where(i => i.ImageDefId.Object is RasterImageDef d && d.IsErased).ToList())
+            {
+                ((RasterImageDef)img.ImageDefId.Object).Image?.Dispose();
+                Model.Entities.Remove(img);
+            }
+        }
+
         internal FrameSetting ImageFrame =>
             Nod.Contains(ImageVars) ? ((RasterVariables)Nod.GetAt(ImageVars).Object).ImageFrame : FrameSetting.ImageFrameAbove;
     }
 
     public class TransactionManager
     {
+        readonly Database db;
         readonly Stack<Transaction> open = new Stack<Transaction>();
+        internal TransactionManager(Database db) { this.db = db; }
         public Transaction StartTransaction()
         {
             var t = new Transaction(this);
@@ -99,6 +111,7 @@ namespace ZwSoft.ZwCAD.DatabaseServices
             if (open.Count > 0 && open.Peek() == t) open.Pop();
             if (commit) { if (open.Count > 0) open.Peek().Undo.AddRange(t.Undo); }
             else for (int i = t.Undo.Count - 1; i >= 0; i--) t.Undo[i]();
+            if (commit && open.Count == 0) db.Purge();
             Host.Redraw();
         }
     }
@@ -121,9 +134,11 @@ namespace ZwSoft.ZwCAD.DatabaseServices
         public bool Contains(string key) => items.ContainsKey(key);
         public ObjectId GetAt(string key) => items[key];
 
+        // An object already held under the key is erased and replaced.
         public ObjectId SetAt(string key, DBObject value)
         {
             bool had = items.TryGetValue(key, out var old);
+            if (had && old.Object != value) old.Object?.Erase();
             value.Db = Db;
             items[key] = value.ObjectId;
             Db?.Record(() => { if (had) items[key] = old; else items.Remove(key); value.Db = null; });

@@ -24,13 +24,21 @@ namespace ZwSoft.ZwCAD.ApplicationServices
             Text = "ZwCAD";
             Size = new Size(1024, 768);
             Controls.AddRange(new Control[] { View, History, commandLine });
-            commandLine.KeyDown += (s, e) =>
+            // Keys typed over the drawing view go to the command line too.
+            KeyPreview = true;
+            KeyDown += (s, e) =>
             {
-                if (e.KeyCode != Keys.Enter && e.KeyCode != Keys.Escape) return;
+                if (e.KeyCode != Keys.Enter && e.KeyCode != Keys.Escape || ActiveControl != commandLine && ActiveControl != View) return;
                 e.SuppressKeyPress = true;
                 var line = e.KeyCode == Keys.Escape ? Host.Esc : commandLine.Text;
                 commandLine.Text = "";
                 Host.Submit(line);
+            };
+            KeyPress += (s, e) =>
+            {
+                if (ActiveControl != View || char.IsControl(e.KeyChar)) return;
+                commandLine.AppendText(e.KeyChar.ToString());
+                e.Handled = true;
             };
             pending.Tick += (s, e) => Host.RunPending();
             FormClosing += (s, e) => Host.Quit();
@@ -38,7 +46,9 @@ namespace ZwSoft.ZwCAD.ApplicationServices
 
         protected override void Dispose(bool disposing)
         {
-            if (disposing) pending.Dispose();
+            // From the finalizer (process exit with the window still open) Mono's drawing is already gone: nothing to do.
+            if (!disposing) return;
+            pending.Dispose();
             base.Dispose(disposing);
         }
     }
@@ -116,8 +126,16 @@ namespace ZwSoft.ZwCAD.ApplicationServices
         protected override void OnMouseDown(MouseEventArgs e)
         {
             base.OnMouseDown(e);
+            Focus();
             last = down = e.Location;
             panning = e.Button == MouseButtons.Left || e.Button == MouseButtons.Middle;
+        }
+
+        // The wheel goes to the focused control, so the view takes the focus while the mouse is over it.
+        protected override void OnMouseEnter(EventArgs e)
+        {
+            base.OnMouseEnter(e);
+            if (FindForm() == Form.ActiveForm) Focus();
         }
 
         protected override void OnMouseMove(MouseEventArgs e)

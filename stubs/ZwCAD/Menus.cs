@@ -55,12 +55,14 @@ namespace ZwSoft.ZwCAD.ApplicationServices
         internal Toolbar(string name, bool visible)
         {
             Name = name;
-            strip.Visible = visible;
+            Visible = visible;
             Host.Window.Controls.Add(strip);
         }
 
         public string Name { get; }
-        public bool Visible { get => strip.Visible; set => strip.Visible = value; }
+        // The toolbar's own setting, also while the main window is hidden (tests).
+        bool visible;
+        public bool Visible { get => visible; set => strip.Visible = visible = value; }
 
         internal void AddButton(string label, string image, string macro)
         {

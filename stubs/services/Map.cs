@@ -1,5 +1,5 @@
 // Part of the stand-in server for G-Irudia's outside services: draws the map of a box (WMS GetMap,
-// WMTS and TMS tiles): a grid of map-unit lines labelled with their coordinates, and the places.
+// WMTS and TMS tiles): a grid of map-unit lines labelled with their coordinates, and the places; and icons.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -38,6 +38,24 @@ namespace GIrudiaServices
         }
 
         static readonly object Gate = new object();
+
+        /// <summary>A 16 x 16 icon for a name (/icon/{name}.png): a disc in a colour computed from the name, with its first letter.</summary>
+        public static byte[] Icon(string name)
+        {
+            int hash = name.Aggregate(17, (h, c) => h * 31 + c);
+            lock (Gate)
+            using (var bmp = new Bitmap(16, 16, PixelFormat.Format32bppArgb))
+            using (Graphics g = Graphics.FromImage(bmp))
+            using (var font = new Font(FontFamily.GenericSansSerif, 7, FontStyle.Bold))
+            using (var brush = new SolidBrush(Color.FromArgb(40 + (hash & 0x7F), 40 + (hash >> 8 & 0x7F), 40 + (hash >> 16 & 0x7F))))
+            using (var ms = new MemoryStream()) {
+                g.Clear(Color.Transparent);
+                g.FillEllipse(brush, 0, 0, 15, 15);
+                g.DrawString(name.Substring(0, 1).ToUpperInvariant(), font, Brushes.White, 3, 2);
+                bmp.Save(ms, ImageFormat.Png);
+                return ms.ToArray();
+            }
+        }
 
         /// <summary>Draws box (minx, miny, maxx, maxy in srs) at w x h pixels and encodes it in format.
         /// One drawing at a time: Mono's GDI+ text drawing is not safe across threads.</summary>

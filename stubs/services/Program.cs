@@ -1,6 +1,6 @@
 // Stand-in of the outside web services G-Irudia uses: one small HTTP server on 127.0.0.1 answering
-// WMS (/wms), WMTS (/wmts), TMS tiles (/tms/{z}/{x}/{y}.png), the LIDAR height service (/lidar) and the
-// terrain-profile service (/profile). Every answer is computed from the request.
+// WMS (/wms), WMTS (/wmts), TMS tiles (/tms/{z}/{x}/{y}.png), the LIDAR height service (/lidar), the
+// terrain-profile service (/profile) and icons (/icon/{name}.png). Every answer is computed from the request.
 // Port: first command-line argument, else environment variable GIRUDIA_PORT, else 8765.
 using System;
 using System.Collections.Generic;
@@ -72,6 +72,7 @@ namespace GIrudiaServices
                 else if (path == "/wmts") a = Wmts.Kvp(q, self);
                 else if (path.StartsWith("/wmts/")) a = Wmts.Rest(path);
                 else if (path.StartsWith("/tms/")) a = Wmts.Tms(path);
+                else if (path.StartsWith("/icon/") && path.EndsWith(".png")) a = new Answer(200, "image/png", Map.Icon(path.Substring(6, path.Length - 10)));
                 else if (path == "/lidar") a = new Answer(200, "text/plain", Lidar(q));
                 else if (path == "/profile") {
                     string body = ctx.Request.HttpMethod == "POST" ? new StreamReader(ctx.Request.InputStream, ctx.Request.ContentEncoding).ReadToEnd() : "";

@@ -12,11 +12,7 @@ Public Class ConfigTests
     Private ReadOnly backup As String = Path.GetTempFileName()
 
     Shared Sub New()
-        Try
-            GIrudiaServices.Server.Start(8765)
-        Catch ex As Exception When TypeOf ex Is Net.HttpListenerException OrElse TypeOf ex Is Net.Sockets.SocketException
-            ' Already listening: that one answers.
-        End Try
+        PluginHost.StartServer()
     End Sub
 
     Public Sub New()

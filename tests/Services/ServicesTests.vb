@@ -8,11 +8,7 @@ Public Class ServicesTests
     Private Const Url As String = "http://127.0.0.1:8765/"
 
     Shared Sub New()
-        Try
-            GIrudiaServices.Server.Start(8765)
-        Catch ex As Exception When TypeOf ex Is Net.HttpListenerException OrElse TypeOf ex Is Net.Sockets.SocketException
-            ' Already listening (in this process, or started by hand): that one answers.
-        End Try
+        PluginHost.StartServer()
         Config.LoadConfig()
     End Sub
 
