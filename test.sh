@@ -3,7 +3,6 @@
 set -eo pipefail
 cd "$(dirname "$0")"
 ./build.sh
-export PATH="$PWD/stubs/desktop:$PATH"
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 cd tests/bin/Debug
 export MONO_IOMAP=all

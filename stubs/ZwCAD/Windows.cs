@@ -38,8 +38,10 @@ namespace ZwSoft.ZwCAD.Windows
         public string Name { get; set; }
         public PaletteSetStyles Style { get; set; }
         public bool KeepFocus { get; set; }
-        public Size MinimumSize { get => form.MinimumSize; set => form.MinimumSize = value; }
-        public Size Size { get => form.Size; set => form.Size = value; }
+        // Sizes are those of the palette's content; the window's frame comes on top.
+        public Size MinimumSize { get => form.MinimumSize - Frame; set => form.MinimumSize = value + Frame; }
+        public Size Size { get => form.ClientSize; set => form.ClientSize = value; }
+        Size Frame => form.Size - form.ClientSize;
         public bool Visible { get => form.Visible; set => form.Visible = value; }
         // It always floats.
         public DockSides Dock => DockSides.None;
