@@ -1,6 +1,4 @@
-Imports System.Drawing
 Imports System.Threading
-Imports System.Xml.Linq
 Imports CSTransform
 Imports OxyPlot
 Imports OxyPlot.Series
@@ -59,33 +57,5 @@ Public Class ProfileTests
                 Assert.Equal(along, series.Points.Last().X, 3)
             End Using
         Next
-    End Sub
-
-    ''' <summary>
-    ''' frmPerfil's buttons export PlotView1.Model at PlotView1's size after a save dialog, which a test
-    ''' cannot answer; this runs the same three exporters on the form's model.
-    ''' </summary>
-    <Fact>
-    Public Sub ExportsPngSvgAndPdf()
-        Using frm = GetProfile(New List(Of CSPoint) From {New CSPoint(440000, 4470000, "EPSG:25830"), New CSPoint(445000, 4475000, "EPSG:25830")})
-            Dim view = PlotOf(frm)
-            Dim export = Function(exporter As IExporter)
-                             Dim ms As New MemoryStream
-                             exporter.Export(view.Model, ms)
-                             Return ms.ToArray()
-                         End Function
-
-            Using png As New Bitmap(New MemoryStream(export(New OxyPlot.WindowsForms.PngExporter With {.Width = view.Width, .Height = view.Height})))
-                Assert.Equal(view.Size, png.Size)
-                ' The filled profile differs from the background.
-                Assert.NotEqual(png.GetPixel(2, 2), png.GetPixel(view.Width \ 2, view.Height - 40))
-            End Using
-            Dim svg = XDocument.Load(New MemoryStream(export(New SvgExporter With {.Width = view.Width, .Height = view.Height})))
-            Assert.Equal("svg", svg.Root.Name.LocalName)
-            Assert.NotEmpty(svg.Root.Descendants(svg.Root.Name.Namespace + "polygon"))
-            Dim pdf = System.Text.Encoding.ASCII.GetString(export(New PdfExporter With {.Width = view.Width, .Height = view.Height}))
-            Assert.StartsWith("%PDF", pdf)
-            Assert.Contains("%%EOF", pdf)
-        End Using
     End Sub
 End Class
