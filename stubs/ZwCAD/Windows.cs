@@ -48,6 +48,8 @@ namespace ZwSoft.ZwCAD.Windows
 
         public Palette Add(string name, Control control)
         {
+            // The palette is never smaller than its content as laid out in this host's fonts.
+            form.MinimumSize = new Size(Math.Max(control.Width, MinimumSize.Width), Math.Max(control.Height, MinimumSize.Height)) + Frame;
             control.Dock = DockStyle.Fill;
             form.Controls.Add(control);
             return new Palette(name);
