@@ -4,7 +4,7 @@
 set -eo pipefail
 cd "$(dirname "$0")"
 [ -f 004_GIrudia/src/bin/Debug/G-Irudia.dll ] || ./build.sh
-export MONO_IOMAP=all
+export MONO_IOMAP=all FONTCONFIG_FILE="$PWD/stubs/fonts/fonts.conf"
 mono stubs/services/bin/Debug/GIrudiaServices.exe "${GIRUDIA_PORT:-8765}" &
 server=$!
 trap 'kill $server 2>/dev/null' EXIT

@@ -3,6 +3,7 @@
 set -eo pipefail
 cd "$(dirname "$0")"
 ./build.sh
+export FONTCONFIG_FILE="$PWD/stubs/fonts/fonts.conf"
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 cd tests/bin/Debug
 export MONO_IOMAP=all
