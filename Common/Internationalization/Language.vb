@@ -12,9 +12,8 @@ Namespace Internationalization
         Private ReadOnly pCode As String
         Private ReadOnly texts As New Dictionary(Of String, String)
 
-        ' CodeBase is where the assembly was loaded from, even when the host shadow-copies it.
         Private Shared Function LangFolder() As String
-            Return Path.Combine(Path.GetDirectoryName(New Uri(GetType(Language).Assembly.CodeBase).LocalPath), "lang")
+            Return ConfigLoader.Config.getMyPath() & "lang"
         End Function
 
         ''' <summary>

@@ -69,7 +69,7 @@ Public Class BackgroundTests
                     Host.RunCommand("G-Irudia-GetFullBG")
                     Dim b = Config.getServiceBox(), box = {b.XMin, b.YMin, b.XMax, b.YMax}
                     Assert.True(PluginHost.WaitFor(Function() Covered(box)))
-                    Dim v = CurrentView()
+                    Dim v = PluginHost.CurrentView()
                     Near({(b.XMin + b.XMax) / 2, b.YMax - b.YMin}, {(v(0) + v(2)) / 2, v(3) - v(1)})
                     Near(box, Corners(Images().Single()))
                 End Sub)
@@ -190,13 +190,7 @@ Public Class BackgroundTests
     ''' <summary>Zooms with the plug-in's Zooming; returns the view as the CAD's system variables give it.</summary>
     Private Shared Function View(xMin As Double, yMin As Double, xMax As Double, yMax As Double) As Double()
         G_Irudia.Zooming.ZoomWindow(xMin, yMin, xMax, yMax)
-        Return CurrentView()
-    End Function
-
-    Private Shared Function CurrentView() As Double()
-        Dim c As Point3d = CadApp.GetSystemVariable("VIEWCTR"), h As Double = CadApp.GetSystemVariable("VIEWSIZE")
-        Dim s As Point2d = CadApp.GetSystemVariable("SCREENSIZE"), w = h * s.X / s.Y
-        Return {c.X - w / 2, c.Y - h / 2, c.X + w / 2, c.Y + h / 2}
+        Return PluginHost.CurrentView()
     End Function
 
     ''' <summary>Every point of a 5 x 5 grid inside the box lies on an image.</summary>

@@ -45,7 +45,7 @@ Public Class ToolsTests
                                   cb2.SelectedIndex = 0
                                   PluginHost.Click(s, "btOK_Click")
                                   ' Bilbao's box (500000, 4784000)-(510000, 4793000), whole in the view and filling it one way.
-                                  Dim v = CurrentView()
+                                  Dim v = PluginHost.CurrentView()
                                   Assert.Equal({505000.0, 4788500.0}, {Math.Round((v(0) + v(2)) / 2, 3), Math.Round((v(1) + v(3)) / 2, 3)})
                                   Assert.True(v(2) - v(0) >= 9999.999 AndAlso v(3) - v(1) >= 8999.999)
                                   Assert.True(Math.Abs(v(2) - v(0) - 10000) < 0.001 OrElse Math.Abs(v(3) - v(1) - 9000) < 0.001)
@@ -132,7 +132,7 @@ Public Class ToolsTests
     ''' <summary>Runs the steps on the UI thread with this active map and view; then restores both.</summary>
     Private Shared Sub WithView(service As Integer, map As Integer, box As Double(), steps As Action)
         PluginHost.Run(Sub()
-                           Dim saved = {Config.ActServiceID, Config.ActMapID}, view = CurrentView()
+                           Dim saved = {Config.ActServiceID, Config.ActMapID}, view = PluginHost.CurrentView()
                            Config.ActServiceID = service
                            Config.ActMapID = map
                            G_Irudia.Zooming.ZoomWindow(box(0), box(1), box(2), box(3))
@@ -145,13 +145,6 @@ Public Class ToolsTests
                            End Try
                        End Sub)
     End Sub
-
-    ''' <summary>XMin, YMin, XMax, YMax of the view.</summary>
-    Private Shared Function CurrentView() As Double()
-        Dim c As Point3d = CadApp.GetSystemVariable("VIEWCTR"), h As Double = CadApp.GetSystemVariable("VIEWSIZE")
-        Dim s As Point2d = CadApp.GetSystemVariable("SCREENSIZE"), w = h * s.X / s.Y
-        Return {c.X - w / 2, c.Y - h / 2, c.X + w / 2, c.Y + h / 2}
-    End Function
 
     Private Shared Function IdentButton(id As String) As RadioButton
         Return PluginHost.Main.CtlIdentificationsManager1.pnlAvailableIdentifications.Controls.OfType(Of RadioButton).First(Function(b) CType(b.Tag, G_Irudia.IdentifyInfo).ID = id)

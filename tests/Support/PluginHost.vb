@@ -88,6 +88,13 @@ Public NotInheritable Class PluginHost
         End Get
     End Property
 
+    ''' <summary>XMin, YMin, XMax, YMax of the CAD's view, from its system variables.</summary>
+    Public Shared Function CurrentView() As Double()
+        Dim c As ZwSoft.ZwCAD.Geometry.Point3d = Application.GetSystemVariable("VIEWCTR"), h As Double = Application.GetSystemVariable("VIEWSIZE")
+        Dim s As ZwSoft.ZwCAD.Geometry.Point2d = Application.GetSystemVariable("SCREENSIZE"), w = h * s.X / s.Y
+        Return {c.X - w / 2, c.Y - h / 2, c.X + w / 2, c.Y + h / 2}
+    End Function
+
     ''' <summary>Calls a control's private event handler, as a click on it would.</summary>
     Public Shared Sub Click(owner As Object, handler As String)
         owner.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(owner, {owner, EventArgs.Empty})
