@@ -270,9 +270,8 @@ Public Class GMain
         If sender.DialogResult = Windows.Forms.DialogResult.OK Then
             If DocHandlers.HasMaps() Then
                 DocHandlers.getActiveDocMapGetter(Nothing, context).RemoveBG()
-                Config.clearCurrentMapCache()
-                DocHandlers.getActiveDocMapGetter(Nothing, context).GetBG(False)
             End If
+            Config.clearCurrentMapCache()
             cbMapas_SelectedIndexChanged(Nothing, Nothing)
         End If
         Return True
@@ -285,10 +284,12 @@ Public Class GMain
 
         Else
             If MsgBox(Config.Lang.getText4Key("main.mapsmenu.remove.msg"), MsgBoxStyle.YesNo + MsgBoxStyle.Question, Config.AppName) = MsgBoxResult.Yes Then
-                ' The background is cleared before the map is deleted from its service.
+                ' The background and the map's downloaded tiles are cleared before the map is deleted
+                ' from its service.
                 If DocHandlers.HasMaps() Then
                     ClearBG()
                 End If
+                Config.clearCurrentMapCache()
                 Config.Services.ItemById(Config.ActServiceID).Maps.DeleteById(Config.ActMapID)
                 loadMapCombo()
                 If cbMapas.Items.Count > 0 Then

@@ -270,7 +270,7 @@ Public Class MapGettingFunctions
 
         Next i
 
-        lbUpdating.Visible = True
+        lbUpdating.Visible = ColPeticiones.Count > 0
 
         Dim i1 As Integer = 0
 
@@ -323,7 +323,7 @@ Public Class MapGettingFunctions
 
         Next i
 
-        lbUpdating.Visible = True
+        lbUpdating.Visible = ColPeticiones.Count > 0
         Dim i1 As Integer = 0
 
         Do While i1 < Config.NumConcurrentRequests And i1 < ColPeticiones.Count
@@ -383,7 +383,7 @@ Public Class MapGettingFunctions
             End If
 
         Next
-        lbUpdating.Visible = True
+        lbUpdating.Visible = ColPeticiones.Count > 0
         Dim i1 As Integer = 0
 
         Do While i1 < Config.NumConcurrentRequests And i1 < ColPeticiones.Count

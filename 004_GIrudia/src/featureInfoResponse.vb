@@ -49,8 +49,8 @@ Public Class featureInfoResponse
     End Sub
 
     ''' <summary>
-    ''' Runs the query and sets WasOK and StatusMessage. The early Exit Sub paths return before
-    ''' IdentFinished is raised.
+    ''' Runs the query, sets WasOK and StatusMessage, and raises IdentFinished on every path that
+    ''' returns.
     ''' </summary>
     Public Sub DoNewIdent()
         Dim RequestString As String = pgFI.ToUrlEncodedString
@@ -82,6 +82,7 @@ Public Class featureInfoResponse
                     'Salir, el mensaje informa que el servidor nos envía una imagen
                     StatusMessage = Config.Lang.getText4Key("FeatureInfo.ERROR.QueryError")
                     WasOK = False
+                    RaiseEvent IdentFinished(Me)
                     Exit Sub
                 End If
                 Dim sr As New StreamReader(resp.GetResponseStream)
@@ -96,6 +97,7 @@ Public Class featureInfoResponse
                     'Salir, el mensaje informa que el servidor nos envía un error
                     StatusMessage = Config.Lang.getText4Key("FeatureInfo.ERROR.QueryError")
                     WasOK = False
+                    RaiseEvent IdentFinished(Me)
                     Exit Sub
                 End If
                 ' A layer whose root has no records adds neither a table nor a title.
@@ -104,7 +106,7 @@ Public Class featureInfoResponse
                     ' TList is grown before the table is added, so TList(k) stays the title of
                     ' DSInfo.Tables(k). It follows the tables, not pLayers.
                     ReDim Preserve TList(DSInfo.Tables.Count)
-                    TList(DSInfo.Tables.Count) = CType(Config.ActMap, WMS).Layers.GetTitle4LayerName(pLayers(i))
+                    TList(DSInfo.Tables.Count) = If(TypeOf Config.ActMap Is WMS, CType(Config.ActMap, WMS).Layers.GetTitle4LayerName(pLayers(i)), pLayers(i))
                     ' Columns come from the first record only. addTableRow fills values by
                     ' position, so every record must carry the same non-hidden attributes in the
                     ' same order. A record with more of them overflows the row array.
@@ -174,11 +176,13 @@ Public Class featureInfoResponse
                     Else
                         StatusMessage = Config.Lang.getText4Key("FeatureInfo.NoResults")
                         WasOK = False
+                        RaiseEvent IdentFinished(Me)
                         Exit Sub
                     End If
                 Else
                     StatusMessage = Config.Lang.getText4Key("FeatureInfo.NoResults")
                     WasOK = False
+                    RaiseEvent IdentFinished(Me)
                     Exit Sub
                 End If
                 ' OutF must follow the renamed file so the browser and FormClosed find it.

@@ -51,6 +51,7 @@ Public Class BackgroundTests
                         Host.RunCommand("G-Irudia-GetBG")
                         If span = 0 Then Assert.True(PluginHost.WaitFor(Function() Not first.Contains(Images().Single())))
                         Assert.Equal(first.Count, Images().Count)
+                        Assert.False(PluginHost.Main.lbUpdatingBG.Visible)
 
                         v = View(380000, 4390000, 500000, 4480000)
                         Host.RunCommand("G-Irudia-GetBG")
@@ -177,7 +178,7 @@ Public Class BackgroundTests
         Return CadApp.DocumentManager.MdiActiveDocument.Database.Model.Entities.OfType(Of RasterImage).ToList()
     End Function
 
-    Private Shared Function FileOf(img As RasterImage) As String
+    Friend Shared Function FileOf(img As RasterImage) As String
         Return CType(img.ImageDefId.Object, RasterImageDef).SourceFileName
     End Function
 
@@ -194,7 +195,7 @@ Public Class BackgroundTests
     End Function
 
     ''' <summary>Every point of a 5 x 5 grid inside the box lies on an image.</summary>
-    Private Shared Function Covered(box As Double()) As Boolean
+    Friend Shared Function Covered(box As Double()) As Boolean
         Dim all = Images().Select(AddressOf Corners).ToList()
         For i = 0 To 4
             For j = 0 To 4

@@ -83,24 +83,36 @@ Public Class MapsTests
                          Dim id = AddMap(CType(Config.Services.ItemById(1).Maps, OGCMaps.WMSMaps).Add("Edit test", 1, False, "image/png", "EPSG:25830", OGCMaps.MapMode.Tiled), 1)
                          CType(Config.Services.ItemById(1).Maps.ItemById(id), OGCMaps.WMS).Layers.Add("places", "Places", "default", "", True)
                          G_Irudia.Zooming.ZoomWindow(420000, 4420000, 460000, 4450000)
+                         Dim v = PluginHost.CurrentView()
                          Host.RunCommand("G-Irudia-GetBG")
                          Try
-                             Assert.True(PluginHost.WaitFor(Function() Images().Count > 0))
-                             Dim first = Images(), marker = Config.TempPath & id & "@1" & Path.DirectorySeparatorChar & "marker"
+                             Assert.True(PluginHost.WaitFor(Function() Drawn(v, Date.MinValue)))
+                             Dim marker = Config.TempPath & id & "@1" & Path.DirectorySeparatorChar & "marker"
                              IO.File.WriteAllText(marker, "")
                              Dim e = Open(Of G_Irudia.MapEditor)("mnuEdit_Click")
                              Assert.True(e.btNext2.Enabled)
                              Assert.Equal({"Edit test", "image/png"}, {e.tbMapName.Text, e.cbImageFormat.Text.Split(" "c)(0)})
                              e.tvLayersTree.Nodes(0).Nodes(0).Checked = True
                              e.chkTransparent.Checked = True
+                             Dim edited = Date.Now
                              PluginHost.Click(e, "btNext2_Click")
-                             Assert.True(PluginHost.WaitFor(Function() Images().Count > 0 AndAlso Not Images().Any(AddressOf first.Contains)))
+                             ' Every tile of the view placed, each downloaded after the edit.
+                             Assert.True(PluginHost.WaitFor(Function() Drawn(v, edited)))
                              Assert.False(IO.File.Exists(marker))
                              Config.LoadServices()
                              Dim map As OGCMaps.WMS = Config.ActMap
                              Assert.True(map.Transparent)
                              Assert.Equal("EPSG:25830", map.SRS)
                              Assert.Equal({"grid", "places"}, map.Layers.GetNamesAsList())
+                             ' With no background shown, the next request draws the edited map too.
+                             Host.RunCommand("G-Irudia-ClearBG")
+                             e = Open(Of G_Irudia.MapEditor)("mnuEdit_Click")
+                             e.tvLayersTree.Nodes(0).Nodes(1).Checked = False
+                             edited = Date.Now
+                             PluginHost.Click(e, "btNext2_Click")
+                             Assert.Empty(Images())
+                             Host.RunCommand("G-Irudia-GetBG")
+                             Assert.True(PluginHost.WaitFor(Function() Drawn(v, edited)))
                          Finally
                              Host.RunCommand("G-Irudia-ClearBG")
                          End Try
@@ -132,7 +144,7 @@ Public Class MapsTests
     End Sub
 
     <Fact>
-    Public Sub RemoveRefusesALockedMapAndAfterYesDropsTheMap()
+    Public Sub RemoveRefusesALockedMapAndAfterYesDropsTheMapAndItsTiles()
         WithSettings(Sub()
                          Dim main = PluginHost.Main, boxes = PluginHost.Boxes.Count
                          Config.ActServiceID = 1
@@ -140,18 +152,42 @@ Public Class MapsTests
                          PluginHost.Click(main, "mnuRemove_Click")
                          Assert.Equal(Config.Lang.getText4Key("main.mapsmenu.lockedmap"), PluginHost.Boxes(boxes))
                          Dim items = main.cbMapas.Items.Count
-                         Dim id = AddMap(CType(Config.Services.ItemById(1).Maps, OGCMaps.WMSMaps).Add("Remove test", 1, False, "image/png", "EPSG:25830", OGCMaps.MapMode.Full), 1)
+                         Dim id = AddTiledMap("Remove test", "grid")
                          Assert.Equal(items + 1, main.cbMapas.Items.Count)
-                         PluginHost.Click(main, "mnuRemove_Click") ' the question gets PluginHost.Answer, Yes
-                         Assert.Equal(Config.Lang.getText4Key("main.mapsmenu.remove.msg"), PluginHost.Boxes.Last())
-                         Assert.Equal(items, main.cbMapas.Items.Count)
-                         Assert.Equal(0, main.cbMapas.SelectedIndex)
-                         Assert.EndsWith("|" & Config.ActMapID & "@" & Config.ActServiceID, CStr(main.cbMapas.Items(0)))
-                         Assert.Contains("activeService=""" & Config.ActServiceID & """ activeMap=""" & Config.ActMapID & """", IO.File.ReadAllText(Config.getMyPath() & "G-Irudia.config"))
-                         Config.LoadServices()
-                         Assert.Null(Config.Services.ItemById(1).Maps.ItemById(id))
+                         G_Irudia.Zooming.ZoomWindow(420000, 4420000, 460000, 4450000)
+                         Dim v = PluginHost.CurrentView()
+                         Host.RunCommand("G-Irudia-GetBG")
+                         Try
+                             Assert.True(PluginHost.WaitFor(Function() Drawn(v, Date.MinValue)))
+                             Dim removed = Date.Now
+                             PluginHost.Click(main, "mnuRemove_Click") ' the question gets PluginHost.Answer, Yes
+                             Assert.Equal(Config.Lang.getText4Key("main.mapsmenu.remove.msg"), PluginHost.Boxes.Last())
+                             Assert.Equal(items, main.cbMapas.Items.Count)
+                             Assert.Equal(0, main.cbMapas.SelectedIndex)
+                             Assert.EndsWith("|" & Config.ActMapID & "@" & Config.ActServiceID, CStr(main.cbMapas.Items(0)))
+                             Assert.Contains("activeService=""" & Config.ActServiceID & """ activeMap=""" & Config.ActMapID & """", IO.File.ReadAllText(Config.getMyPath() & "G-Irudia.config"))
+                             Config.LoadServices()
+                             Assert.Null(Config.Services.ItemById(1).Maps.ItemById(id))
+                             ' A map added next takes the removed one's id, and gets tiles of its own.
+                             Assert.Equal(id, AddTiledMap("Places test", "places"))
+                             Host.RunCommand("G-Irudia-GetBG")
+                             Assert.True(PluginHost.WaitFor(Function() Drawn(v, removed)))
+                         Finally
+                             Host.RunCommand("G-Irudia-ClearBG")
+                         End Try
                      End Sub)
     End Sub
+
+    Private Shared Function AddTiledMap(name As String, layer As String) As Integer
+        Dim id = CType(Config.Services.ItemById(1).Maps, OGCMaps.WMSMaps).Add(name, 1, False, "image/png", "EPSG:25830", OGCMaps.MapMode.Tiled)
+        CType(Config.Services.ItemById(1).Maps.ItemById(id), OGCMaps.WMS).Layers.Add(layer, layer, "default", "", True)
+        Return AddMap(id, 1)
+    End Function
+
+    ''' <summary>The view lies wholly on images whose files were written since the time given.</summary>
+    Private Shared Function Drawn(view As Double(), since As Date) As Boolean
+        Return BackgroundTests.Covered(view) AndAlso Images().All(Function(i) IO.File.GetLastWriteTime(BackgroundTests.FileOf(i)) >= since)
+    End Function
 
     ''' <summary>Saves a map just added to a service's maps and makes it the active one.</summary>
     Private Shared Function AddMap(id As Integer, service As Integer) As Integer

@@ -192,6 +192,8 @@ Public Class OptionsTests
                            PluginHost.Click(PluginHost.Main, "mnuAbout_Click")
                            Using box = Windows.Forms.Application.OpenForms.OfType(Of G_Irudia.AboutBox)().Single()
                                Assert.True(box.Visible)
+                               Assert.Equal("G-Irudia", box.Text)
+                               Assert.StartsWith("G-Irudia" & vbCrLf & "Version 3.0.0", box.Controls.OfType(Of Label).Single().Text)
                            End Using
                        End Sub)
     End Sub

@@ -80,23 +80,37 @@ Public Class ToolsTests
     End Sub
 
     <Fact>
-    Public Sub IdentifyReportsAMapItCannotQueryAndAPointWithoutFeatures()
+    Public Sub IdentifyReportsAMapItCannotQueryAPointWithoutFeaturesAndARefusedRequest()
         WithView(2, 1, Spain, Sub()
                                   PluginHost.Main.mnuIdentify_Click(Nothing, Nothing)
                                   IdentButton("activemap").Checked = True
                                   Assert.Equal(Config.Lang.getText4Key("FeatureInfo.ERROR.MapNotQueryable"), PluginHost.Boxes.Last())
                                   Assert.False(IdentButton("activemap").Checked)
+                                  ' An identification with its own service still answers, titled by its layer's name.
+                                  Host.Answer("512345,4487654")
+                                  Host.Answer("^C")
+                                  Dim b = IdentButton("places")
+                                  b.Checked = True
+                                  Assert.True(PluginHost.WaitFor(Function() Not b.Checked))
+                                  Assert.Equal("places", System.Windows.Forms.Application.OpenForms.OfType(Of G_Irudia.featureInfoResponse)().Single().tbTableName.Text)
+                                  PluginHost.Click(PluginHost.Main.CtlIdentificationsManager1, "btFinish_Click")
                               End Sub)
-        ' No place lies in this view.
-        WithView(1, 1, {520000, 4510000, 521000, 4511000}, Sub()
-                                                               PluginHost.Main.mnuIdentify_Click(Nothing, Nothing)
-                                                               Dim n = PluginHost.Boxes.Count
-                                                               Host.Answer("520500,4510500")
-                                                               IdentButton("places").Checked = True
-                                                               Assert.True(PluginHost.WaitFor(Function() PluginHost.Boxes.Count > n))
-                                                               Assert.Equal(Config.Lang.getText4Key("FeatureInfo.NoResults"), PluginHost.Boxes.Last())
-                                                               PluginHost.Click(PluginHost.Main.CtlIdentificationsManager1, "btFinish_Click")
-                                                           End Sub)
+        ' No place lies in the first view; the second point lies outside the second view, which the service refuses.
+        For Each c In {({520000, 4510000, 521000, 4511000, "520500,4510500", "FeatureInfo.NoResults"}),
+                       ({449500, 4449500, 450500, 4450500, "300000,4450000", "FeatureInfo.ERROR.QueryError"})}
+            WithView(1, 1, {CDbl(c(0)), CDbl(c(1)), CDbl(c(2)), CDbl(c(3))}, Sub()
+                                                                               Dim idm = PluginHost.Main.CtlIdentificationsManager1
+                                                                               PluginHost.Main.mnuIdentify_Click(Nothing, Nothing)
+                                                                               Dim n = PluginHost.Boxes.Count
+                                                                               Host.Answer(CStr(c(4)))
+                                                                               IdentButton("places").Checked = True
+                                                                               Assert.True(PluginHost.WaitFor(Function() PluginHost.Boxes.Count > n))
+                                                                               Assert.Equal(Config.Lang.getText4Key(CStr(c(5))), PluginHost.Boxes.Last())
+                                                                               Assert.True(idm.pnlAvailableIdentifications.Enabled)
+                                                                               Assert.False(idm.lbIdentifying.Visible)
+                                                                               PluginHost.Click(idm, "btFinish_Click")
+                                                                           End Sub)
+        Next
     End Sub
 
     <Fact>
