@@ -94,8 +94,6 @@ namespace ZwSoft.ZwCAD.ApplicationServices
     {
         internal Point2d ViewCenter = new Point2d(210, 148.5);
         internal double ViewHeight = 297;
-        // One instance per class for commands declared on instance methods.
-        internal readonly Dictionary<Type, object> CommandObjects = new Dictionary<Type, object>();
 
         internal Document()
         {

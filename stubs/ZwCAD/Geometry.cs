@@ -10,7 +10,6 @@ namespace ZwSoft.ZwCAD.Geometry
         public double Y { get; }
         public static Vector2d operator -(Point2d a, Point2d b) => new Vector2d(a.X - b.X, a.Y - b.Y);
         public static Point2d operator +(Point2d p, Vector2d v) => new Point2d(p.X + v.X, p.Y + v.Y);
-        public override string ToString() => $"({X},{Y})";
     }
 
     public struct Vector2d
@@ -51,7 +50,6 @@ namespace ZwSoft.ZwCAD.Geometry
         public static bool operator !=(Point3d a, Point3d b) => !(a == b);
         public override bool Equals(object o) => o is Point3d p && p == this;
         public override int GetHashCode() => X.GetHashCode() ^ Y.GetHashCode() ^ Z.GetHashCode();
-        public override string ToString() => $"({X},{Y},{Z})";
     }
 
     public struct Vector3d

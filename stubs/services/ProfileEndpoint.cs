@@ -13,7 +13,7 @@ namespace GIrudiaServices
     {
         const int Samples = 200;   // samples over the whole line, plus every vertex
 
-        public static string Answer(NameValueCollection query, string body)
+        public static string Answer(NameValueCollection query)
         {
             var watch = Stopwatch.StartNew();
             var ci = CultureInfo.InvariantCulture;

@@ -6,7 +6,6 @@ using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
 using System.Globalization;
-using System.IO;
 using System.Net;
 using System.Text;
 using System.Threading;
@@ -74,10 +73,7 @@ namespace GIrudiaServices
                 else if (path.StartsWith("/tms/")) a = Wmts.Tms(path);
                 else if (path.StartsWith("/icon/") && path.EndsWith(".png")) a = new Answer(200, "image/png", Map.Icon(path.Substring(6, path.Length - 10)));
                 else if (path == "/lidar") a = new Answer(200, "text/plain", Lidar(q));
-                else if (path == "/profile") {
-                    string body = ctx.Request.HttpMethod == "POST" ? new StreamReader(ctx.Request.InputStream, ctx.Request.ContentEncoding).ReadToEnd() : "";
-                    a = new Answer(200, "application/json", ProfileEndpoint.Answer(q, body));
-                }
+                else if (path == "/profile") a = new Answer(200, "application/json", ProfileEndpoint.Answer(q));
                 else a = new Answer(404, "text/plain", "No service at " + path);
             }
             catch (Exception ex) {

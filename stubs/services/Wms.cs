@@ -1,5 +1,5 @@
 // Part of the stand-in server for G-Irudia's outside services: WMS 1.1.1 and 1.3.0
-// (GetCapabilities, GetMap, GetFeatureInfo in text/xml or text/plain, service exception reports).
+// (GetCapabilities, GetMap, GetFeatureInfo in text/xml, service exception reports).
 using System;
 using System.Collections.Specialized;
 using System.Globalization;
@@ -14,7 +14,7 @@ namespace GIrudiaServices
         public static readonly double[] Spain = { 100000, 3900000, 1100000, 4900000 };
         static readonly string[] Crs = { "EPSG:25830", "EPSG:23030", "EPSG:4326", "CRS:84" };
         static readonly string[] Layers = { "grid", "places" };
-        static readonly string[] InfoFormats = { "text/xml", "text/plain" };
+        static readonly string[] InfoFormats = { "text/xml" };
         static readonly XNamespace XLink = "http://www.w3.org/1999/xlink";
 
         public static bool InSpain(double x, double y)
@@ -107,8 +107,6 @@ namespace GIrudiaServices
             var root = new XElement("FeatureInfoResponse");
             foreach (string layer in layers)
                 root.Add(layer == "grid" ? GridCell(box, x, y) : Place(box, srs, x, y));
-            if (format == "text/plain")
-                return new Answer(200, format, string.Join("\n", root.Elements().Select(e => e.Name + ": " + string.Join(", ", e.Attributes().Select(a => a.Name + "=" + a.Value)))));
             return new Answer(200, format, root.ToString());
         }
 

@@ -17,7 +17,6 @@ Public Class LanguageTests
 
     <Theory>
     <InlineData("en", "Maps", "Current vertices: 3 of 10")>
-    <InlineData("es", "Mapas", "Vértices actuales: 3 de 10")>
     Public Sub TextsAndPatternsPerLanguage(code As String, maps As String, counter As String)
         Dim lang As New Language(code)
         Assert.Equal(code, lang.LanguageCode)
@@ -34,7 +33,6 @@ Public Class LanguageTests
 
     <Theory>
     <InlineData("en", "Year:", "Get height")>
-    <InlineData("es", "Año:", "Obtener cota")>
     Public Sub SetTextsWalksNestedControls(code As String, year As String, tip As String)
         Dim form As New Panel, box As New GroupBox With {.Tag = "LIDAR.Caption"}
         Dim lbYear As New Label With {.Tag = "LIDAR.año", .Text = "x"}

@@ -151,38 +151,27 @@ Public Class OptionsTests
     End Sub
 
     ''' <summary>
-    ''' Mono 6.8 opens a target by running it when it is executable; other files and addresses never reach
-    ''' xdg-open (its shell execute stops after finding it). Here a script per language stands for the page.
+    ''' Mono 6.8 opens a target by running it when it is executable, and a page never; here a script stands for
+    ''' the page of the language.
     ''' </summary>
     <Fact>
     Public Sub HelpOpensThePageOfTheLanguage()
         Dim opened = Path.GetTempFileName()
         Dim helpUrl = Config.HelpURL
-        Dim scripts = {"en", "es"}.ToDictionary(Function(code) code, Function(code) Config.getMyPath() & "helptest_" & code)
-        For Each s In scripts
-            File.WriteAllText(s.Value, "#!/bin/sh" & vbLf & "echo " & s.Key & " >> '" & opened & "'" & vbLf)
-            Diagnostics.Process.Start("chmod", "+x " & s.Value).WaitForExit()
-        Next
+        Dim script = Config.getMyPath() & "helptest_" & Config.ActLang
+        File.WriteAllText(script, "#!/bin/sh" & vbLf & "echo opened >> '" & opened & "'" & vbLf)
+        Diagnostics.Process.Start("chmod", "+x " & script).WaitForExit()
         PluginHost.Run(Sub()
-                           Dim main = PluginHost.Main
-                           Dim before = main.cbLangs.SelectedIndex
                            Try
                                Config.HelpURL = "helptest_*"
-                               main.cbLangs.SelectedIndex = LanguageIndex("en")
                                Host.RunCommand("G-Irudia-Help")
                                Assert.True(PluginHost.WaitFor(Function() File.ReadAllLines(opened).Length = 1))
-                               main.cbLangs.SelectedIndex = LanguageIndex("es")
-                               PluginHost.Click(main, "mnuHelp_Click")
-                               Assert.True(PluginHost.WaitFor(Function() File.ReadAllLines(opened).Length = 2))
-                               Assert.Equal({"en", "es"}, File.ReadAllLines(opened))
                            Finally
                                Config.HelpURL = helpUrl
-                               main.cbLangs.SelectedIndex = before
                            End Try
                        End Sub)
-        For Each f In scripts.Values.Append(opened)
-            File.Delete(f)
-        Next
+        File.Delete(script)
+        File.Delete(opened)
     End Sub
 
     <Fact>

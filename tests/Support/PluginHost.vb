@@ -2,6 +2,9 @@ Imports System.Reflection
 Imports System.Threading
 Imports ZwSoft.ZwCAD.ApplicationServices
 
+' Config is one shared state read from one settings file, so no two tests may run at once.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' One stand-in CAD with the plug-in loaded, for the whole test run, on a UI thread of its own, and the
 ''' stand-in map server beside it. Tests run their steps on that thread through Run.
