@@ -10,8 +10,8 @@ Imports OGCMaps
 Imports System.Collections.Generic
 
 ''' <summary>
-''' Jig for a polyline whose last vertex is a dummy that follows the cursor. While the jig exists, a
-''' message filter swallows right clicks.
+''' Jig for a polyline whose last vertex is a dummy that follows the cursor. From construction until
+''' ClearJig, a message filter swallows right clicks.
 ''' </summary>
 Friend Class BulgePolyJig
     Inherits EntityJig
@@ -200,6 +200,7 @@ Friend Class BulgePolyJig
     Friend Sub ClearJig()
         ' The entity is disposed, so the jig cannot be used afterwards.
         Me.Entity.Dispose()
+        System.Windows.Forms.Application.RemoveMessageFilter(_filter)
     End Sub
 
     Friend Sub RestartJig()

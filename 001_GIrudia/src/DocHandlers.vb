@@ -5,7 +5,7 @@ Imports Autodesk.AutoCAD.ApplicationServices
 Module DocHandlers
 #Region "Leer Estado Teclado"
     ' API que nos informa del estado de una tecla del teclado
-    Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Long) As Integer
+    Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Integer) As Short
     Private tmr As Timer = Nothing
     Private tmrO As Object
 #End Region
@@ -131,7 +131,7 @@ Module DocHandlers
     Private Sub tmrTick()
         ' While any polled key or button reports a press, the timer keeps running and this check
         ' repeats every 500 ms, so the map waits until the drag or wheel action ends.
-        If GetAsyncKeyState(4) = 0 AndAlso GetAsyncKeyState(1) = 0 AndAlso GetAsyncKeyState(2) = 0 AndAlso GetAsyncKeyState(5) = 0 AndAlso GetAsyncKeyState(5) = 0 Then
+        If GetAsyncKeyState(4) = 0 AndAlso GetAsyncKeyState(1) = 0 AndAlso GetAsyncKeyState(2) = 0 AndAlso GetAsyncKeyState(5) = 0 AndAlso GetAsyncKeyState(6) = 0 Then
             tmr.Stop()
             Dim mg1 As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
             Dim mg2 As MapGettingFunctions = getDocMapGetter(Nothing, tmrO, Threading.SynchronizationContext.Current)

@@ -206,9 +206,9 @@ Public Class ExtensionPeticion
         EscalaOriginal = EscalaOriginalBaia
         If EscalaOriginal <> Escala Then
             If EscalaOriginal <> ConfigLoader.Config.Scales(0) Then
-                ' Skipped for the last entry because the loop then ends past the upper bound, and
-                ' Scales(indexBajo) would be out of range.
-                If EscalaOriginal <> ConfigLoader.Config.Scales(ConfigLoader.Config.Scales.GetUpperBound(0)) Then
+                ' Skipped when no scale reaches the input, because the loop then ends past the
+                ' upper bound, and Scales(indexBajo) would be out of range.
+                If indexBajo <= ConfigLoader.Config.Scales.GetUpperBound(0) Then
                     If ConfigLoader.Config.Scales(indexBajo) - Escala >= Escala - ConfigLoader.Config.Scales(indexBajo - 1) Then
                         EscalaOriginal = ConfigLoader.Config.Scales(indexBajo - 1)
                     End If

@@ -669,6 +669,7 @@ CanelledTile:
         ActRecuest.Active = False
         ActRecuest.URL = ""
         ActRecuest.Tile = Nothing
+        ActRecuest.TMSTile = Nothing
 
         'Y sigo con lo mío
         'Si quedan tiles pendientes

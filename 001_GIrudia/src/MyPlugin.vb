@@ -32,6 +32,9 @@ Public Class MyPlugin
             ' Wrapping both the list and the path in ';' makes only a whole entry count as a
             ' match, so a folder that is merely part of a longer entry is still added.
             If (";" & mTPath & ";").IndexOf(";" & MyPath & ";") < 0 Then
+                If mTPath <> "" AndAlso Not mTPath.EndsWith(";") Then
+                    mTPath = mTPath & ";"
+                End If
                 AutoCADApplication.SetSystemVariable("TRUSTEDPATHS", mTPath & MyPath & ";")
             End If
 

@@ -28,7 +28,7 @@ Public Class ProxySettings
         Dim ServerList As String = ",,,"
 
         For index As Integer = 1 To ConfigLoader.Config.Services.Count
-            If ConfigLoader.Config.Services.Item(index).URL.IndexOf("/") >= 0 Then
+            If ConfigLoader.Config.Services.Item(index).URL.Split("/"c).Length > 2 Then
                 Dim ParsedLine As String = ConfigLoader.Config.Services.Item(index).URL.Split("/"c)(2)
                 If (ServerList & ",,,").IndexOf("," & ParsedLine & ",") < 0 Then
                     ' A shared host's box takes the UseProxy value of the first service seen with
@@ -87,7 +87,7 @@ Public Class ProxySettings
         For index As Integer = 0 To lstServices.CheckedIndices.Count - 1
             ' Matching is by host, so every service on a checked host gets the proxy.
             For service As Integer = 1 To ConfigLoader.Config.Services.Count
-                If ConfigLoader.Config.Services.Item(service).URL.Split("/"c)(2) = lstServices.Items(lstServices.CheckedIndices(index)) Then
+                If ConfigLoader.Config.Services.Item(service).URL.Split("/"c).Length > 2 AndAlso ConfigLoader.Config.Services.Item(service).URL.Split("/"c)(2) = lstServices.Items(lstServices.CheckedIndices(index)) Then
                     ConfigLoader.Config.Services.Item(service).UseProxy = True
 
                 End If

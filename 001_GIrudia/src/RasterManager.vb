@@ -15,40 +15,42 @@ Public Class RasterManager
         Locked = True
         Dim oAcadDoc As Document = If(IsNothing(oDoc), Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument, oDoc)
 
-        Dim myLock As DocumentLock = oAcadDoc.LockDocument
-        Dim db As Database = oAcadDoc.Database
-        Dim tr As Transaction = db.TransactionManager.StartTransaction()
-        Using tr
-            Dim bt As BlockTable = DirectCast(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
-            Dim btr As BlockTableRecord = DirectCast(tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite), BlockTableRecord)
+        Try
+            Using myLock As DocumentLock = oAcadDoc.LockDocument
+                Dim db As Database = oAcadDoc.Database
+                Dim tr As Transaction = db.TransactionManager.StartTransaction()
+                Using tr
+                    Dim bt As BlockTable = DirectCast(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
+                    Dim btr As BlockTableRecord = DirectCast(tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite), BlockTableRecord)
 
-            Dim RasterDefDictId As ObjectId = RasterImageDef.GetImageDictionary(db)
-            If Not RasterDefDictId.IsNull Then
-                Dim rasterDefDict As DBDictionary = TryCast(tr.GetObject(RasterDefDictId, OpenMode.ForWrite), DBDictionary)
-                Dim elims As New List(Of Object)
-                Dim dbe As DictionaryEntry
-                For Each dbe In rasterDefDict
-                    ' The ",," prefix makes a key that starts with AppName_ match at index 2, so
-                    ' the test "> 0" also accepts prefixed keys. Only this add-in's definitions
-                    ' are erased.
-                    If (",," & dbe.Key).IndexOf(ConfigLoader.Config.AppName + "_") > 0 Then
-                        TryCast(tr.GetObject(CType(dbe.Value, ObjectId), OpenMode.ForWrite), RasterImageDef).Erase()
-                        elims.Add(dbe.Value)
+                    Dim RasterDefDictId As ObjectId = RasterImageDef.GetImageDictionary(db)
+                    If Not RasterDefDictId.IsNull Then
+                        Dim rasterDefDict As DBDictionary = TryCast(tr.GetObject(RasterDefDictId, OpenMode.ForWrite), DBDictionary)
+                        Dim elims As New List(Of Object)
+                        Dim dbe As DictionaryEntry
+                        For Each dbe In rasterDefDict
+                            ' The ",," prefix makes a key that starts with AppName_ match at index 2, so
+                            ' the test "> 0" also accepts prefixed keys. Only this add-in's definitions
+                            ' are erased.
+                            If (",," & dbe.Key).IndexOf(ConfigLoader.Config.AppName + "_") > 0 Then
+                                TryCast(tr.GetObject(CType(dbe.Value, ObjectId), OpenMode.ForWrite), RasterImageDef).Erase()
+                                elims.Add(dbe.Value)
+                            End If
+                        Next
+                        ' Keys are removed after the loop because the dictionary cannot change while it is
+                        ' being enumerated.
+                        While elims.Count > 0
+                            rasterDefDict.Remove(elims(0))
+                            elims.Remove(elims(0))
+                        End While
                     End If
-                Next
-                ' Keys are removed after the loop because the dictionary cannot change while it is
-                ' being enumerated.
-                While elims.Count > 0
-                    rasterDefDict.Remove(elims(0))
-                    elims.Remove(elims(0))
-                End While
-            End If
-            tr.Commit()
-        End Using
-
-        myLock.Dispose()
-        tr.Dispose()
-        Locked = False
+                    tr.Commit()
+                End Using
+                tr.Dispose()
+            End Using
+        Finally
+            Locked = False
+        End Try
         oAcadDoc.Editor.UpdateScreen()
     End Sub
 
@@ -114,14 +116,13 @@ Public Class RasterManager
 
         imageDef.Load()
 
-        ' SuggestName avoids clashing with existing keys; the file name is the fallback.
-        Dim rDictionaryKey As String = RasterImageDef.SuggestName(rasterDefDict, imageFilespec)
+        ' SuggestName avoids clashing with existing keys; the prefixed file name is the fallback.
+        ' The prefix is what EraseRaster later matches on.
+        Dim rDictionaryKey As String = RasterImageDef.SuggestName(rasterDefDict, ConfigLoader.Config.AppName + "_" + Path.GetFileName(imageFilespec))
 
         If String.IsNullOrEmpty(rDictionaryKey) Then
-            rDictionaryKey = Path.GetFileNameWithoutExtension(imageFilespec)
+            rDictionaryKey = ConfigLoader.Config.AppName + "_" + Path.GetFileNameWithoutExtension(imageFilespec)
         End If
-        ' The prefix is what EraseRaster later matches on.
-        rDictionaryKey = ConfigLoader.Config.AppName + "_" + rDictionaryKey
         ' Opened for write only around SetAt, then returned to read.
         rasterDefDict.UpgradeOpen()
 

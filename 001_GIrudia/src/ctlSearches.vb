@@ -18,6 +18,7 @@ Public Class ctlSearches
     ''' </summary>
     ''' <param name="SearchID">Identificador de la búsqueda a ejecutar</param>
     Public Sub Prepare(ByVal SearchID As Integer)
+        For Each c As Control In Panel1.Controls.Cast(Of Control)().ToList() : c.Dispose() : Next
         Panel1.Controls.Clear()
         MySearch = Config.Searches(SearchID)   'Obtiene la búsqueda a realizar
         'Recupera el título de la búsqueda
@@ -89,6 +90,7 @@ Public Class ctlSearches
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub ComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If DirectCast(sender, ComboBox).SelectedIndex < 0 Then Exit Sub
         'Calcula el nivel actual. 'Coge los controles siguientes
         Dim NivelActual As Integer = sender.name.ToString.Substring(2) 'Name es cbN siendo N el nivel actual
         ' The last level has no following combo box to fill.

@@ -289,17 +289,18 @@ namespace LIDAR
                 // application, and it excludes TLS 1.0.
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls11 | SecurityProtocolType.Tls12;
                 //pedimos al servicio
-                HttpWebResponse objResponse = (HttpWebResponse)objRequest.GetResponse();
+                using (HttpWebResponse objResponse = (HttpWebResponse)objRequest.GetResponse())
                 // The response is read with StreamReader's default encoding detection. If
-                // GetResponse or ReadToEnd throws, the streams are not closed here.
-                StreamReader objSR = new StreamReader(objResponse.GetResponseStream());
-                string content = objSR.ReadToEnd();
-                //cerramos streams
-                objSR.Close();
-                objSR.Dispose();
-                objResponse.Close();
-                //retornamos
-                return content;
+                // ReadToEnd throws, the using blocks still close the streams.
+                using (StreamReader objSR = new StreamReader(objResponse.GetResponseStream())) {
+                    string content = objSR.ReadToEnd();
+                    //cerramos streams
+                    objSR.Close();
+                    objSR.Dispose();
+                    objResponse.Close();
+                    //retornamos
+                    return content;
+                }
             }
             catch (Exception ex) {
                 // Every failure, including HTTP error statuses raised by GetResponse, is rethrown
@@ -319,7 +320,7 @@ namespace LIDAR
         string pMessage;
         Exception pInnerException;
 
-        public LidarException(string Mesage, Exception InnerException)
+        public LidarException(string Mesage, Exception InnerException) : base(Mesage, InnerException)
         // Constructor
         {
             pMessage = "";
@@ -338,9 +339,8 @@ namespace LIDAR
         }
 
         /// <summary>
-        /// This hides the base InnerException rather than overriding it. Code holding the object as
-        /// an Exception sees null there, because the base constructor is never given the inner
-        /// exception.
+        /// This hides the base InnerException rather than overriding it. The base constructor is
+        /// given the same inner exception, so code holding the object as an Exception sees it too.
         /// </summary>
         public new Exception InnerException
         // Objeto Exception englobado devuelto por el proceso que ha generado el error

@@ -28,7 +28,7 @@ Public Class Asistant
             ' minID stays at MaxValue when no WMS service is configured, and then no info is
             ' loaded.
             If minID < Integer.MaxValue Then
-                Me.cbWMS.Text = Me.cbWMS.Items(0).ToString()
+                Me.cbWMS.Text = Config.Services.ItemById(minID).URL
                 loadInfo(Config.getConnection(minID, OGCMaps.MapType.WMS))
             End If
         End If
@@ -114,10 +114,11 @@ Public Class Asistant
 
         ' The server is contacted only when there is no connection yet or the URL text has
         ' changed. Otherwise the cached connection is kept.
-        If IsNothing(CurConn) OrElse CurConn.Url.ToLower <> Me.cbWMS.Text Then
+        If IsNothing(CurConn) OrElse CurConn.Url.ToLower <> Me.cbWMS.Text.ToLower Then
             Try
                 CurConn = Config.WMSConnections.getConnectionByURL(Me.cbWMS.Text, True, Proxy)
             Catch ex As Exception
+                CurConn = Nothing
                 MsgBox(Config.Lang.getText4Key("Asistant.ERROR.ConnectionError"), MsgBoxStyle.Exclamation, Config.AppName)
                 Exit Sub
             End Try
@@ -172,7 +173,9 @@ Public Class Asistant
         Me.tvLayersTree.Nodes.Clear()
         If Me.CurConn.Capabilities.Capability.Layer.Layers.Count = 0 Then
             ' A service with no sublayers gets a single checkable leaf for the top layer. Its tag
-            ' uses the same five fields as the other leaves.
+            ' uses the same five fields as the other leaves. A top layer without a style gets
+            ' "default", as the other leaves do.
+            If IsNothing(Me.CurConn.Capabilities.Capability.Layer.Style) Then Me.CurConn.Capabilities.Capability.Layer.Style = New OgcConnector.Capabilities.Style With {.Name = "default"}
             Dim n As TreeNode = Me.tvLayersTree.Nodes.Add(Me.CurConn.Capabilities.Capability.Layer.Name & "|" & Me.CurConn.Capabilities.Capability.Layer.Style.Name & "|all|all", "Todas las capas", 2)
             ' A missing legend is filled in with an empty URL so the tag concatenation below can
             ' read OnlineResource.
@@ -269,9 +272,8 @@ Public Class Asistant
                 End If
             End If
         Next
-        ' If no format passes the filter, the list is empty and setting index 0 raises
-        ' ArgumentOutOfRangeException.
-        Me.cbImageFormat.SelectedIndex = 0
+        ' If no format passes the filter, the list stays empty and nothing is selected.
+        If Me.cbImageFormat.Items.Count > 0 Then Me.cbImageFormat.SelectedIndex = 0
     End Sub
 
     Private Sub tvLayersTree_AfterCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvLayersTree.AfterCollapse
@@ -319,7 +321,7 @@ Public Class Asistant
     Private Sub btNext2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btNext2.Click
         Dim selectedLayers As New List(Of String)()
         GetSelectedNodes(tvLayersTree.Nodes, selectedLayers)
-        If selectedLayers.Count = 0 Or Me.tbMapName.Text = "" Then
+        If selectedLayers.Count = 0 Or Me.tbMapName.Text = "" Or Me.cbImageFormat.SelectedIndex < 0 Then
             MsgBox(Config.Lang.getText4Key("Asistant.ERROR.NoMapInfo"), MsgBoxStyle.Information, Config.AppName)
             Exit Sub
         End If

@@ -173,6 +173,7 @@ Class BulgePolyJig
 
     Sub ClearJig()
         MyBase.Entity.Dispose()
+        System.Windows.Forms.Application.RemoveMessageFilter(_filter)
     End Sub
 
     Sub RestartJig()

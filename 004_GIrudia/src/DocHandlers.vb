@@ -1,7 +1,7 @@
 Module DocHandlers
     Private tmr As System.Windows.Forms.Timer = Nothing
     Private tmrO
-    Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Long) As Integer
+    Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Integer) As Short
 
 
     Public Function getActiveDocMapGetter(lbUpdating As Windows.Forms.Label, context As Threading.SynchronizationContext) As MapGettingFunctions
@@ -154,7 +154,7 @@ Module DocHandlers
             If GetAsyncKeyState(System.Windows.Forms.Keys.LButton) = 0 Then
                 If GetAsyncKeyState(System.Windows.Forms.Keys.RButton) = 0 Then
                     If GetAsyncKeyState(System.Windows.Forms.Keys.XButton1) = 0 Then
-                        If GetAsyncKeyState(System.Windows.Forms.Keys.XButton1) = 0 Then
+                        If GetAsyncKeyState(System.Windows.Forms.Keys.XButton2) = 0 Then
                             ' Stop first so that no further tick fires while the map request runs.
                             tmr.Stop()
                             Dim mg As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)

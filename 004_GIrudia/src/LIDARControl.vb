@@ -193,8 +193,8 @@ Public Class LIDARControl
         End If
         getting = False
 
-        'Get height directly
-        Me.getCota()
+        'Get height directly, unless the point prompt was cancelled
+        If cspt.Y <> 0 Then Me.getCota()
 
     End Sub
 

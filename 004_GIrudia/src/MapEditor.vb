@@ -38,7 +38,7 @@ Public Class MapEditor
         Next
 
         For i = 0 To cbImageFormat.Items.Count - 1
-            If cbImageFormat.Items(i) = CurMap.ImageFormat Then cbImageFormat.SelectedIndex = i : Exit For
+            If cbImageFormat.Items(i).ToString.Split(" ")(0) = CurMap.ImageFormat Then cbImageFormat.SelectedIndex = i : Exit For
         Next
 
         chkTransparent.Checked = CurMap.Transparent
@@ -83,6 +83,8 @@ Public Class MapEditor
 
         'The root layer has no child layers
         If CurConn.Capabilities.Capability.Layer.Layers.Count = 0 Then
+            ' A root layer without a style gets "default", as the other leaves do.
+            If IsNothing(CurConn.Capabilities.Capability.Layer.Style) Then CurConn.Capabilities.Capability.Layer.Style = New OgcConnector.Capabilities.Style With {.Name = "default"}
             mainNode = tvLayersTree.Nodes.Add(CurConn.Capabilities.Capability.Layer.Name & "|" & _
                     CurConn.Capabilities.Capability.Layer.Style.Name & "|" & _
                     "all|all", "Todas las capas", 2)
@@ -93,10 +95,10 @@ Public Class MapEditor
                 CurConn.Capabilities.Capability.Layer.Style.LegendUrl.OnlineResource = ""
             End If
 
-            ' The tag holds Name|Style|Title|LegendUrl with the fields split by "|". The save step
-            ' reads the pieces back by position.
+            ' The tag holds Name|Style|Title|LegendUrl|Queryable with the fields split by "|". The
+            ' save step reads the pieces back by position.
             mainNode.Tag = CurConn.Capabilities.Capability.Layer.Name & "|" & CurConn.Capabilities.Capability.Layer.Style.Name & _
-                "|" & CurConn.Capabilities.Capability.Layer.Title & "|" & CurConn.Capabilities.Capability.Layer.Style.LegendUrl.OnlineResource
+                "|" & CurConn.Capabilities.Capability.Layer.Title & "|" & CurConn.Capabilities.Capability.Layer.Style.LegendUrl.OnlineResource & "|" & CurConn.Capabilities.Capability.Layer.Queryable
             mainNode.StateImageIndex = 2
             mainNode.SelectedImageIndex = 2
         Else
@@ -226,9 +228,7 @@ Public Class MapEditor
                         ' btNext2_Click saves only the text before the first space, e.g.
                         ' "image/png".
                         cbImageFormat.Items.Add(CStr(CurConn.Capabilities.Capability.Request.Operations.Item(OgcConnector.Capabilities.OperationName.GetMap).Formats(i) & " " & ConfigLoader.Config.Lang.getText4Key("format." & CurConn.Capabilities.Capability.Request.Operations.Item(OgcConnector.Capabilities.OperationName.GetMap).Formats(i).Split("/")(1))).Trim)
-                        ' This preselection compares against ConfigLoader.Config.ActMap rather
-                        ' than CurMap.
-                        If CType(ConfigLoader.Config.ActMap, OGCMaps.WMS).ImageFormat = CurConn.Capabilities.Capability.Request.Operations.Item(OgcConnector.Capabilities.OperationName.GetMap).Formats(i) Then cbImageFormat.SelectedIndex = cbImageFormat.Items.Count - 1
+                        If CurMap.ImageFormat = CurConn.Capabilities.Capability.Request.Operations.Item(OgcConnector.Capabilities.OperationName.GetMap).Formats(i) Then cbImageFormat.SelectedIndex = cbImageFormat.Items.Count - 1
                 End Select
             End If
         Next
@@ -285,9 +285,9 @@ Public Class MapEditor
         Dim Layers As New List(Of String)
         GetSelectedNodes(tvLayersTree.Nodes, Layers)
 
-        ' Save is refused when no leaf layer is checked, the name is empty, or no format is
-        ' selected.
-        If Layers.Count = 0 Or tbMapName.Text = "" OrElse IsNothing(cbImageFormat.SelectedItem) Then
+        ' Save is refused when no leaf layer is checked, the name is empty, or no format or SRS
+        ' is selected.
+        If Layers.Count = 0 Or tbMapName.Text = "" OrElse IsNothing(cbImageFormat.SelectedItem) OrElse IsNothing(cbSRS.SelectedItem) Then
             MsgBox(ConfigLoader.Config.Lang.getText4Key("Asistant.ERROR.NoMapInfo"), MsgBoxStyle.Information, ConfigLoader.Config.AppName)
             Exit Sub
         End If

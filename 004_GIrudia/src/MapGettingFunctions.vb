@@ -165,16 +165,19 @@ Public Class MapGettingFunctions
     End Sub
 
     ''' <summary>
-    ''' Every call replaces all getters with new ones and attaches the completion handlers. When
-    ''' IsEvent is False, focus goes back to the main window afterwards.
+    ''' Every call replaces the getters of the idle slots with new ones and attaches the
+    ''' completion handlers; a slot still downloading keeps its getter and its place in the limit.
+    ''' When IsEvent is False, focus goes back to the main window afterwards.
     ''' </summary>
     Public Sub GetBG(ByVal Optional IsEvent As Boolean = False)
         For i = 0 To Recuests.GetUpperBound(0)
-            Recuests(i) = New Recuest
+            If IsNothing(Recuests(i)) OrElse Not Recuests(i).Active Then
+                Recuests(i) = New Recuest
 
-            Recuests(i).TheGetter = New GetterClass(context)
-            AddHandler Recuests(i).TheGetter.FileGot, AddressOf GetterDownEnd
-            AddHandler Recuests(i).TheGetter.FileGotError, AddressOf GetterDownErr
+                Recuests(i).TheGetter = New GetterClass(context)
+                AddHandler Recuests(i).TheGetter.FileGot, AddressOf GetterDownEnd
+                AddHandler Recuests(i).TheGetter.FileGotError, AddressOf GetterDownErr
+            End If
         Next i
         setupProxy()
 
@@ -693,6 +696,7 @@ Public Class MapGettingFunctions
         Re.Active = False
         Re.URL = ""
         Re.Tile = Nothing
+        Re.TMSTile = Nothing
         If ColPeticiones.Count > 0 Then
             launchRequest()
         Else

@@ -87,7 +87,7 @@ Partial Class ProxySettings
         'tbPort
         '
         Me.tbPort.Location = New System.Drawing.Point(270, 26)
-        Me.tbPort.MaxLength = 4
+        Me.tbPort.MaxLength = 5
         Me.tbPort.Name = "tbPort"
         Me.tbPort.Size = New System.Drawing.Size(31, 20)
         Me.tbPort.TabIndex = 5

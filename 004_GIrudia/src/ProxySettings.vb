@@ -22,7 +22,7 @@ Public Class ProxySettings
         'Cargar las URLs
         Dim ServersList As String = ",,,"
         For i As Integer = 1 To ConfigLoader.Config.Services.Count()
-            If ConfigLoader.Config.Services.Item(i).URL.IndexOf("/") >= 0 Then
+            If ConfigLoader.Config.Services.Item(i).URL.Split("/"c).Length > 2 Then
                 Dim TmpSrv As String = ConfigLoader.Config.Services.Item(i).URL.Split("/"c)(2)
                 If (ServersList & ",,,").IndexOf("," & TmpSrv & ",") < 0 Then
                     ' The check state comes from the first service found with this host.
@@ -35,7 +35,7 @@ Public Class ProxySettings
     End Sub
 
     ''' <summary>
-    ''' Only digits and backspace reach the box, and MaxLength is 4, so the port is at most 9999.
+    ''' Only digits and backspace reach the box, and MaxLength is 5, so the port is at most 99999.
     ''' </summary>
     Private Sub tbPort_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles tbPort.KeyPress
         e.KeyChar = LimitTextInput(e.KeyChar)
@@ -84,7 +84,7 @@ Public Class ProxySettings
 
         For i As Integer = 0 To Me.lstServices.CheckedIndices.Count - 1
             For j As Integer = 1 To ConfigLoader.Config.Services.Count()
-                If ConfigLoader.Config.Services.Item(j).URL.Split("/"c)(2) = lstServices.Items(lstServices.CheckedIndices(i)) Then
+                If ConfigLoader.Config.Services.Item(j).URL.Split("/"c).Length > 2 AndAlso ConfigLoader.Config.Services.Item(j).URL.Split("/"c)(2) = lstServices.Items(lstServices.CheckedIndices(i)) Then
                     ConfigLoader.Config.Services.Item(j).UseProxy = True
                 End If
             Next

@@ -25,45 +25,48 @@ Public Class RasterManager
 
         ' When no document is passed, the active document is used.
         Dim doc As Document = If(IsNothing(oDoc), Application.DocumentManager.MdiActiveDocument, oDoc)
-        Dim lock As DocumentLock = doc.LockDocument()
-        Dim db As Database = doc.Database
+        Try
+            Using lock As DocumentLock = doc.LockDocument()
+                Dim db As Database = doc.Database
 
-        Dim trR As Transaction = db.TransactionManager.StartTransaction()
-        Using trR
-            Dim bt As BlockTable = trR.GetObject(db.BlockTableId, OpenMode.ForRead)
-            Dim btr As BlockTableRecord = trR.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
+                Dim trR As Transaction = db.TransactionManager.StartTransaction()
+                Using trR
+                    Dim bt As BlockTable = trR.GetObject(db.BlockTableId, OpenMode.ForRead)
+                    Dim btr As BlockTableRecord = trR.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
 
-            ' work in the RasterImageDef objects and Erase dictionary
-            Dim imgId As ObjectId = RasterImageDef.GetImageDictionary(db)
+                    ' work in the RasterImageDef objects and Erase dictionary
+                    Dim imgId As ObjectId = RasterImageDef.GetImageDictionary(db)
 
-            If Not imgId.IsNull Then
-                Dim dict As DBDictionary = TryCast(trR.GetObject(imgId, OpenMode.ForWrite), DBDictionary)
-                Dim sRast As New List(Of Object)
-                For Each deR As System.Collections.DictionaryEntry In dict
-                    ' The two leading commas put any match at index 2 or later, so a key that
-                    ' begins with "<AppName>_" passes the "> 0" test. For example,
-                    ' "<AppName>_plan" becomes ",,<AppName>_plan" and is found at index 2. The
-                    ' prefix matches anywhere in the key, not only at its start.
-                    Dim e = ",," & deR.Key
-                    If (e.IndexOf(Aplicacion.ConfigLoader.Config.AppName & "_") > 0) Then
-                        TryCast(trR.GetObject(deR.Value, OpenMode.ForWrite), RasterImageDef).Erase()
-                        sRast.Add(deR.Value)
+                    If Not imgId.IsNull Then
+                        Dim dict As DBDictionary = TryCast(trR.GetObject(imgId, OpenMode.ForWrite), DBDictionary)
+                        Dim sRast As New List(Of Object)
+                        For Each deR As System.Collections.DictionaryEntry In dict
+                            ' The two leading commas put any match at index 2 or later, so a key that
+                            ' begins with "<AppName>_" passes the "> 0" test. For example,
+                            ' "<AppName>_plan" becomes ",,<AppName>_plan" and is found at index 2. The
+                            ' prefix matches anywhere in the key, not only at its start.
+                            Dim e = ",," & deR.Key
+                            If (e.IndexOf(Aplicacion.ConfigLoader.Config.AppName & "_") > 0) Then
+                                TryCast(trR.GetObject(deR.Value, OpenMode.ForWrite), RasterImageDef).Erase()
+                                sRast.Add(deR.Value)
+                            End If
+                        Next
+                        ' Entries are removed only after the loop, so the dictionary is not changed
+                        ' while it is being enumerated.
+                        While sRast.Count > 0
+                            dict.Remove(sRast(0))
+                            sRast.Remove(sRast(0))
+                        End While
+
                     End If
-                Next
-                ' Entries are removed only after the loop, so the dictionary is not changed
-                ' while it is being enumerated.
-                While sRast.Count > 0
-                    dict.Remove(sRast(0))
-                    sRast.Remove(sRast(0))
-                End While
 
-            End If
-
-            trR.Commit()
-        End Using
-        lock.Dispose()
-        trR.Dispose()
-        Locked = False
+                    trR.Commit()
+                End Using
+                trR.Dispose()
+            End Using
+        Finally
+            Locked = False
+        End Try
         doc.Editor.UpdateScreen()
     End Sub
     Public Shared Function RasterExists(ByVal RasterName As String, Optional ByVal oDoc As Document = Nothing) As Boolean
@@ -213,17 +216,15 @@ Public Class RasterManager
         ' Load the image to establish its size in pixels.
         imageDef.Load()
 
-        ' Use a unique image name derived from the filename
-        Dim sImageName As String = RasterImageDef.SuggestName(imageDict, imageFilespec)
+        ' Use a unique image name derived from the filename. The "<AppName>_" prefix is what
+        ' EraseRaster looks for, so every definition added here becomes removable by it; it is
+        ' part of the name made unique, so no earlier definition is replaced.
+        Dim sImageName As String = RasterImageDef.SuggestName(imageDict, Aplicacion.ConfigLoader.Config.AppName & "_" & Path.GetFileName(imageFilespec))
 
-        ' Fallback name example: "C:\img\plan.png" gives "plan", which then becomes
-        ' "<AppName>_plan".
+        ' Fallback name example: "C:\img\plan.png" gives "<AppName>_plan".
         If String.IsNullOrEmpty(sImageName) Then
-            sImageName = Path.GetFileNameWithoutExtension(imageFilespec)
+            sImageName = Aplicacion.ConfigLoader.Config.AppName & "_" & Path.GetFileNameWithoutExtension(imageFilespec)
         End If
-        ' This prefix is what EraseRaster looks for, so every definition added here becomes
-        ' removable by it.
-        sImageName = Aplicacion.ConfigLoader.Config.AppName & "_" & sImageName
 
         imageDict.UpgradeOpen()
         Dim imageDefId As ObjectId = imageDict.SetAt(sImageName, imageDef)

@@ -125,7 +125,8 @@ Public Class TileMatrix
                     .TileHeight = TileHeight
                     .TileWidth = TileWidth
                     .TileScale = eScale
-                    getTileCoordinates(.TileCol, .TileRow, XMin2, YMin2, XMax2, YMax2)
+                    ' A tile outside the matrix has no bounds and is left out.
+                    If getTileCoordinates(.TileCol, .TileRow, XMin2, YMin2, XMax2, YMax2) <> "" Then Continue For
                     .XMin = XMin2
                     .XMax = XMax2
                     .YMin = YMin2

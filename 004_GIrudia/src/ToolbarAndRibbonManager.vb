@@ -221,19 +221,22 @@ Module ToolbarAndRibbonManager
                         End Select
                     End If
                 Next
-                SourcePanel = _tab.Panels.ElementAt(1).Source
+                ' The identification panel exists only when identifications were added.
+                If _tab.Panels.Count > 1 Then
+                    SourcePanel = _tab.Panels.ElementAt(1).Source
 
-                ' The panel's Tag holds its language key, so the title can be translated again.
-                SourcePanel.Title = ConfigLoader.Config.Lang.getText4Key(SourcePanel.Tag)
-                For Each Itm As RibbonItem In SourcePanel.Items
-                    For Each SItm As RibbonItem In CType(Itm, RibbonRowPanel).Items
-                        If SItm.GetType Is GetType(RibbonToggleButton) Then
-                            ' Each toggle's Tag holds its IdentifyInfo, and IdentNames must
-                            ' contain an entry for the active language.
-                            CType(SItm, RibbonToggleButton).Text = CType(SItm.Tag, IdentifyInfo).IdentNames.Item(ConfigLoader.Config.ActLang)
-                        End If
+                    ' The panel's Tag holds its language key, so the title can be translated again.
+                    SourcePanel.Title = ConfigLoader.Config.Lang.getText4Key(SourcePanel.Tag)
+                    For Each Itm As RibbonItem In SourcePanel.Items
+                        For Each SItm As RibbonItem In CType(Itm, RibbonRowPanel).Items
+                            If SItm.GetType Is GetType(RibbonToggleButton) Then
+                                ' Each toggle's Tag holds its IdentifyInfo, and IdentNames must
+                                ' contain an entry for the active language.
+                                CType(SItm, RibbonToggleButton).Text = CType(SItm.Tag, IdentifyInfo).IdentNames.Item(ConfigLoader.Config.ActLang)
+                            End If
+                        Next
                     Next
-                Next
+                End If
             End If
             If activateRibbon Then
                 ' The tab is only brought to the front on request, so reloading labels does not
@@ -288,7 +291,9 @@ Module ToolbarAndRibbonManager
 
     Private Sub IdentificationCancelled() Handles _identControl.IdentificationCancelled
         ' The identification panel is assumed to be the second panel, because LoadRibbon always
-        ' adds the command panel first and AddIdentifyInfos adds its panel after it.
+        ' adds the command panel first and AddIdentifyInfos adds its panel after it; with no
+        ' identifications there is no such panel.
+        If _tab.Panels.Count < 2 Then Exit Sub
         Dim SourcePanel As RibbonPanelSource = _tab.Panels.ElementAt(1).Source
         For Each Itm As RibbonItem In SourcePanel.Items
             For Each SItm As RibbonItem In CType(Itm, RibbonRowPanel).Items

@@ -31,9 +31,8 @@ Public Class WMTSAsistant
         If Config.Services.ItemById(Config.ActServiceID).Type = OGCMaps.MapType.eWMTS Then
             loadInfo(Config.getConnection(Config.ActServiceID, OGCMaps.MapType.eWMTS))
         ElseIf FirstWMTSdId < Integer.MaxValue Then
-            ' Items(0) exists here, because a lowest id below MaxValue means at least one WMTS URL
-            ' was added.
-            cbWMTS.Text = cbWMTS.Items(0).ToString
+            ' The combo shows the URL of the service whose information is loaded.
+            cbWMTS.Text = Config.Services.ItemById(FirstWMTSdId).URL
             loadInfo(Config.getConnection(FirstWMTSdId, OGCMaps.MapType.eWMTS))
         End If
 
@@ -94,11 +93,12 @@ Public Class WMTSAsistant
 
         ' Connects only when there is no connection yet or the URL differs, ignoring case, so the
         ' repeated calls from Next and entering the second tab reuse the current one. If the
-        ' lookup throws, CurConn keeps its previous value.
+        ' lookup throws, CurConn is cleared, so no other service's layers are shown or saved.
         If IsNothing(CurConn) OrElse CurConn.URL.ToLower <> cbWMTS.Text.ToLower Then
             Try
                 CurConn = Config.WMTSConnections.getConnectionByURL(cbWMTS.Text, True, objProxy)
             Catch ex As Exception
+                CurConn = Nothing
                 MsgBox(Config.Lang.getText4Key("Asistant.ERROR.ConnectionError"), MsgBoxStyle.Exclamation, Config.AppName)
                 Return
             End Try

@@ -69,9 +69,8 @@ Public Class WMTSMapEditor
         ' the handler below fills the format and matrix lists from the selected layer.
         rblLayersList.SelectedIndex = -1
 
-        ' When the saved layer is not among the service's layers, SelectedIndex stays -1 and the
-        ' list is left with no selection.
-        If rblLayersList.Items.Count > SelectedIndex Then
+        ' When the saved layer is not among the service's layers, the first layer is selected.
+        If SelectedIndex > -1 Then
             rblLayersList.SelectedIndex = SelectedIndex
         ElseIf rblLayersList.Items.Count > 0 Then
             rblLayersList.SelectedIndex = 0
@@ -106,7 +105,7 @@ Public Class WMTSMapEditor
             cbImageFormat.DataSource = dt2
             cbImageFormat.DisplayMember = "format"
             cbImageFormat.SelectedIndex = -1
-            If cbImageFormat.Items.Count > ImageFormatSelectedIndex Then
+            If ImageFormatSelectedIndex > -1 Then
                 cbImageFormat.SelectedIndex = ImageFormatSelectedIndex
             ElseIf cbImageFormat.Items.Count > 0 Then
                 cbImageFormat.SelectedIndex = 0
@@ -132,7 +131,7 @@ Public Class WMTSMapEditor
             cbSRS.DataSource = dt3
             cbSRS.DisplayMember = "matrix"
             cbSRS.SelectedIndex = -1
-            If cbSRS.Items.Count > SRSSelectedIndex Then
+            If SRSSelectedIndex > -1 Then
                 cbSRS.SelectedIndex = SRSSelectedIndex
             ElseIf cbSRS.Items.Count > 0 Then
                 cbSRS.SelectedIndex = 0

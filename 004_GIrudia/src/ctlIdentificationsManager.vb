@@ -345,7 +345,7 @@ Public Class ctlIdentificationsManager
 
     Private Sub FinishIdent(ByVal gfIDialog As featureInfoResponse)
         ' CancelIdentification clears this flag, so a result that arrives after a cancel is
-        ' ignored.
+        ' not shown, and its window is disposed.
         If identifying Then
             identifying = False
             ' Comprobamos si las identificaciones se han realizado correctamente.
@@ -363,6 +363,9 @@ Public Class ctlIdentificationsManager
             End If
             lbIdentifying.Visible = False
             pnlAvailableIdentifications.Enabled = True
+            chkNewWindow.Enabled = True
+        Else
+            gfIDialog.Dispose()
         End If
     End Sub
 

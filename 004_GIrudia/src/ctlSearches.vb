@@ -30,6 +30,7 @@ Public Class ctlSearches
 
     Sub Prepare(ByVal SearchID As Integer)
         ' Clears the controls of a previous search so Prepare can be called again.
+        For Each c As Control In Panel1.Controls.Cast(Of Control)().ToList() : c.Dispose() : Next
         Panel1.Controls.Clear()
         MySearch = ConfigLoader.Config.Searches.Item(SearchID)
         If MySearch.Traductions.ContainsKey(ConfigLoader.Config.ActLang) Then

@@ -65,7 +65,6 @@ Public Class featureInfoResponse
                 ' own request.
                 Dim req As WebRequest = WebRequest.Create(RequestString.Replace("~", pLayers(i)))
                 If Config.UseProxy And pUseProxy Then
-                    req.PreAuthenticate = True
                     ' The bypass list is ";"-separated.
                     If Config.Services.getProxyBypassList <> "" Then
                         req.Proxy = New WebProxy(Config.ProxyServer & ":" & Config.ProxyPort, True, Config.Services.getProxyBypassList.Split(";")) 'protegido 
@@ -73,13 +72,13 @@ Public Class featureInfoResponse
                         req.Proxy = New WebProxy(Config.ProxyServer & ":" & Config.ProxyPort, True) 'protegido 
                     End If
                     req.Proxy.Credentials = New NetworkCredential(Config.ProxyUser, Config.ProxyPwd) 'protegido 
-                    req.Credentials = New NetworkCredential(Config.ProxyUser, Config.ProxyPwd) 'protegido 
                 End If
                 ' Set process-wide before every request, not just for this one.
                 System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12 Or System.Net.SecurityProtocolType.Tls11
                 Dim resp As HttpWebResponse = DirectCast(req.GetResponse, HttpWebResponse)
-                If resp.ContentType.ToLower <> "text/xml" Then
+                If resp.ContentType.ToLower.Split(";"c)(0).Trim <> "text/xml" Then
                     'Salir, el mensaje informa que el servidor nos envía una imagen
+                    resp.Close()
                     StatusMessage = Config.Lang.getText4Key("FeatureInfo.ERROR.QueryError")
                     WasOK = False
                     RaiseEvent IdentFinished(Me)
@@ -128,9 +127,8 @@ Public Class featureInfoResponse
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12 Or System.Net.SecurityProtocolType.Tls11
             Dim cli As WebClient = New System.Net.WebClient()
             If Config.UseProxy And pUseProxy Then
-                cli.Proxy = New WebProxy(Config.ProxyServer & ":" & Config.ProxyPort, True, Config.Services.getProxyBypassList.Split(";")) 'no protegido
+                cli.Proxy = New WebProxy(Config.ProxyServer & ":" & Config.ProxyPort, True, Config.Services.getProxyBypassList.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)) 'no protegido
                 cli.Proxy.Credentials = New NetworkCredential(Config.ProxyUser, Config.ProxyPwd)   'no protegido
-                cli.Credentials = New NetworkCredential(Config.ProxyUser, Config.ProxyPwd) 'protegido
             End If
             Dim newExtension As String
             Try
@@ -141,7 +139,7 @@ Public Class featureInfoResponse
                     ' Only one request here, with all layers joined by commas.
                     req = DirectCast(WebRequest.Create(New Uri(RequestString.Replace("~", String.Join(",", pLayers.ToArray())))), HttpWebRequest)
                     If Config.UseProxy And pUseProxy Then
-                        req.Proxy = New WebProxy(Config.ProxyServer & ":" & Config.ProxyPort, True, Config.Services.getProxyBypassList.Split(";")) 'no protegido
+                        req.Proxy = New WebProxy(Config.ProxyServer & ":" & Config.ProxyPort, True, Config.Services.getProxyBypassList.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)) 'no protegido
                         req.Proxy.Credentials = New NetworkCredential(Config.ProxyUser, Config.ProxyPwd)   'no protegido
                     End If
                     Dim response As WebResponse = req.GetResponse()

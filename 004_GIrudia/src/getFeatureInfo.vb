@@ -59,8 +59,9 @@ Public Class getFeatureInfo
         ' The same layer list is used both for drawing and for querying.
         sSalida = sSalida & "&layers=" & String.Join(",", Query_Layers.ToArray)
         sSalida = sSalida & "&query_layers=" & String.Join(",", Query_Layers.ToArray)
-        sSalida = sSalida & "&x=" & X_Pix
-        sSalida = sSalida & "&y=" & Y_Pix
+        ' WMS 1.3 names the pixel i and j; earlier versions name it x and y.
+        sSalida = sSalida & If(iMajor <= 1 And iMinor < 3, "&x=", "&i=") & X_Pix
+        sSalida = sSalida & If(iMajor <= 1 And iMinor < 3, "&y=", "&j=") & Y_Pix
         sSalida = sSalida & "&info_format=" & Info_Format
         sSalida = sSalida & "&feature_count=" & Feature_Count
         sSalida = sSalida & "&exceptions=" & Exceptions_Format

@@ -90,8 +90,8 @@ namespace GIrudiaServices
             return new Answer(200, format, Map.Draw(box, w, h, srs, layers, format, transparent));
         }
 
-        /// <summary>The feature of each queried layer under pixel I/J (or X/Y): the grid cell drawn there,
-        /// the nearest place shown in the box. text/xml: one element per feature, fields as attributes.</summary>
+        /// <summary>The feature of each queried layer under pixel I/J (1.3.0) or X/Y (1.1.1): the grid cell drawn there,
+        /// the nearest place shown in the box. text/xml with its charset: one element per feature, fields as attributes.</summary>
         static Answer FeatureInfo(NameValueCollection q, string version)
         {
             string srs, format = q["INFO_FORMAT"] ?? "text/xml";
@@ -100,14 +100,15 @@ namespace GIrudiaServices
             string[] layers;
             Answer err = Check(q, version, "QUERY_LAYERS", out srs, out box, out w, out h, out layers);
             if (err != null) return err;
-            if (!int.TryParse(q["I"] ?? q["X"], out i) || !int.TryParse(q["J"] ?? q["Y"], out j) || i < 0 || j < 0 || i >= w || j >= h)
+            bool v13 = version == "1.3.0";
+            if (!int.TryParse(q[v13 ? "I" : "X"], out i) || !int.TryParse(q[v13 ? "J" : "Y"], out j) || i < 0 || j < 0 || i >= w || j >= h)
                 return Error(version, "InvalidPoint", "Missing or invalid I/J");
             if (!InfoFormats.Contains(format)) return Error(version, "InvalidFormat", "Unsupported INFO_FORMAT: " + format);
             double x = box[0] + (i + 0.5) * (box[2] - box[0]) / w, y = box[3] - (j + 0.5) * (box[3] - box[1]) / h;
             var root = new XElement("FeatureInfoResponse");
             foreach (string layer in layers)
                 root.Add(layer == "grid" ? GridCell(box, x, y) : Place(box, srs, x, y));
-            return new Answer(200, format, root.ToString());
+            return new Answer(200, format + "; charset=UTF-8", root.ToString());
         }
 
         static XElement GridCell(double[] box, double x, double y)
