@@ -149,6 +149,34 @@ Public Class BackgroundTests
     End Sub
 
     <Fact>
+    Public Sub TilesTakeTheConfiguredScaleNearestTheView()
+        WithMap(1, 2, False,
+                Sub()
+                    ' 846.67 units a pixel makes scale 3,000,000: nearer 2,500,000 than 5,000,000, the last one.
+                    Dim s As Point2d = CadApp.GetSystemVariable("SCREENSIZE"), w = 846.67 * s.X
+                    Dim v = View(600000 - w / 2, 4400000, 600000 + w / 2, 4400001)
+                    Host.RunCommand("G-Irudia-GetBG")
+                    Assert.True(PluginHost.WaitFor(Function() Covered(v)))
+                    Assert.All(Images(), Sub(i) Assert.StartsWith("2500000-", Path.GetFileName(FileOf(i))))
+                End Sub)
+    End Sub
+
+    ''' <summary>The same file placed twice: two images, each on a definition of its own.</summary>
+    <Fact>
+    Public Sub ImagesOfOneFileKeepTheirDefinitions()
+        Dim file = Path.Combine(Config.TempPath, "twice.png")
+        Using b As New Drawing.Bitmap(2, 2)
+            b.Save(file)
+        End Using
+        WithMap(1, 1, False,
+                Sub()
+                    G_Irudia.RasterManager.InsertRaster(file, False, New Point3d(0, 0, 0), New Point3d(10, 10, 0))
+                    G_Irudia.RasterManager.InsertRaster(file, False, New Point3d(20, 0, 0), New Point3d(30, 10, 0))
+                    Assert.Equal(2, Images().Select(Function(i) i.ImageDefId.Object).Where(Function(d) d IsNot Nothing AndAlso Not d.IsErased).Distinct().Count())
+                End Sub)
+    End Sub
+
+    <Fact>
     Public Sub QuitEmptiesTheCache()
         Dim file = Config.TempPath & "tile.png"
         IO.File.WriteAllText(file, "")

@@ -113,6 +113,15 @@ Public Class MapsTests
                              Assert.Empty(Images())
                              Host.RunCommand("G-Irudia-GetBG")
                              Assert.True(PluginHost.WaitFor(Function() Drawn(v, edited)))
+                             ' An SRS the service does not offer is not saved until one is chosen.
+                             CType(Config.ActMap, OGCMaps.WMS).SRS = "EPSG:3857"
+                             e = Open(Of G_Irudia.MapEditor)("mnuEdit_Click")
+                             PluginHost.Click(e, "btNext2_Click")
+                             Assert.Equal(Config.Lang.getText4Key("Asistant.ERROR.NoMapInfo"), PluginHost.Boxes.Last())
+                             e.cbSRS.SelectedIndex = 0
+                             PluginHost.Click(e, "btNext2_Click")
+                             Config.LoadServices()
+                             Assert.Equal("EPSG:25830", Config.ActMap.SRS)
                          Finally
                              Host.RunCommand("G-Irudia-ClearBG")
                          End Try
@@ -140,6 +149,12 @@ Public Class MapsTests
                          PluginHost.Click(e, "btNext2_Click")
                          Config.LoadServices()
                          Assert.Equal("image/jpeg", CType(Config.ActMap, OGCMaps.WMTS).ImageFormat)
+                         ' A layer, format and matrix set the service does not offer give way to its first ones.
+                         AddMap(CType(Config.Services.ItemById(2).Maps, OGCMaps.WMTSMaps).Add("Wmts gone", Config.Services.ItemById(2), "none", "image/tiff", "NONE"), 2)
+                         e = Open(Of G_Irudia.WMTSMapEditor)("mnuEdit_Click")
+                         PluginHost.Click(e, "btNext2_Click")
+                         Config.LoadServices()
+                         Assert.Equal({"image/png", "UTM25830"}, {CType(Config.ActMap, OGCMaps.WMTS).ImageFormat, Config.ActMap.SRS})
                      End Sub)
     End Sub
 

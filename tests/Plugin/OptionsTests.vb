@@ -135,9 +135,17 @@ Public Class OptionsTests
                                Assert.Equal(New Uri("http://proxy.example:3128/"), used.Address)
                                Assert.Equal({"user", "secret"}, {CType(used.Credentials, Net.NetworkCredential).UserName, CType(used.Credentials, Net.NetworkCredential).Password})
                                PluginHost.WaitFor(Function() Not main.lbUpdatingBG.Visible)
+
+                               ' A service URL with no host part is listed under none and keeps its flag off.
+                               Dim id = Config.Services.Add("No host", "", "nohost/wms", "WMS", "1.3.0")
+                               PluginHost.Click(main, "mnuProxyServer_Click")
+                               PluginHost.Click(main.ProxySettings1, "btOK_Click")
+                               Assert.True(main.pnlMaps.Visible)
+                               Assert.False(Config.Services.ItemById(id).UseProxy)
                            Finally
                                main.ClearBG()
                                File.WriteAllBytes(SettingsFile, settings)
+                               Config.LoadServices()
                                Config.UseProxy = before.UseProxy
                                Config.ProxyServer = before.ProxyServer
                                Config.ProxyPort = before.ProxyPort

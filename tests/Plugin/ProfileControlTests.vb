@@ -84,6 +84,9 @@ Public Class ProfileControlTests
                            Draw("440000,4470000", "")
                            Assert.Equal({ConfigLoader.Config.Lang.getText4Key("TerrainProfile.ERROR.NotEnoughPoints")}, PluginHost.Boxes)
                            Assert.False(PluginHost.WaitFor(Function() Windows.Forms.Application.OpenForms.OfType(Of frmPerfil)().Any(), 2000))
+                           ' Right clicks reach the application again once a line ends (Mono keeps the filters in message_filters).
+                           Dim filters = CType(GetType(Windows.Forms.Application).GetField("message_filters", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing), ArrayList)
+                           Assert.DoesNotContain(filters.Cast(Of Object), Function(f) f.GetType().Name = "JigFilter")
                        End Sub)
     End Sub
 
