@@ -3,6 +3,6 @@
 set -eo pipefail
 cd "$(dirname "$0")"
 dotnet build G-Irudia.slnx -nologo -v q -clp:ErrorsOnly
-for d in 004_GIrudia/src/bin/Debug tests/bin/Debug; do
+for d in GIrudia/bin/Debug tests/bin/Debug; do
   gcc -shared -fPIC -O2 -o "$d/libuser32.so" stubs/user32/user32.c -lX11
 done
