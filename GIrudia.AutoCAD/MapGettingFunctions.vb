@@ -149,7 +149,7 @@ Public Class MapGettingFunctions
 
         setupProxy()
 
-        If Config.Services.ItemById(Config.ActServiceID).Type = OGCMaps.MapType.wms Then
+        If Config.Services.ItemById(Config.ActServiceID).Type = OGCMaps.MapType.WMS Then
             Dim ThProxy As OgcConnector.ProxySettings = Nothing
             If Config.UseProxy Then
                 ThProxy = New OgcConnector.ProxySettings
@@ -167,12 +167,12 @@ Public Class MapGettingFunctions
             ' The DirectCast throws if the active map is not a WMS even though the service type is
             ' wms.
             Select Case DirectCast(Config.ActMap, OGCMaps.WMS).MapMode
-                Case OGCMaps.MapMode.DirectAccessMode
+                Case OGCMaps.MapMode.Full
                     getMapImage()
                 Case Else
                     RequestTiles()
             End Select
-        ElseIf Config.Services.ItemById(Config.ActServiceID).Type = OGCMaps.MapType.wmts Then
+        ElseIf Config.Services.ItemById(Config.ActServiceID).Type = OGCMaps.MapType.WMTS Then
             RequestWMTS()
         Else
             RequestTMS()
@@ -310,7 +310,7 @@ Public Class MapGettingFunctions
 
     Private Sub RequestTiles()
 
-        Dim Conn As OgcConnector.OgcConnection = Config.getConnection(Config.ActServiceID, OGCMaps.MapType.wms)
+        Dim Conn As OgcConnector.OgcConnection = Config.getConnection(Config.ActServiceID, OGCMaps.MapType.WMS)
 
         If Not IsNothing(Conn) Then
             Dim ExtPeticion As New ExtensionPeticion(Config.getServiceBox(), Config.ActSRID)
@@ -508,7 +508,7 @@ Public Class MapGettingFunctions
                     TheGetMapRequest.Format = .ImageFormat
                     TheGetMapRequest.Transparent = .Transparent
                     TheGetMapRequest.Version = ConnServ.Version
-                    Dim ThConex As OgcConnector.OgcConnection = Config.getConnection(Config.ActServiceID, OGCMaps.MapType.wms)
+                    Dim ThConex As OgcConnector.OgcConnection = Config.getConnection(Config.ActServiceID, OGCMaps.MapType.WMS)
                     If Not IsNothing(ThConex) Then
                         stURL = ThConex.Url
                         ' If the service URL already carries a query string, the GetMap parameters
@@ -787,7 +787,7 @@ CanelledTile:
                 TheGetMapRequest.Format = .ImageFormat
                 TheGetMapRequest.Transparent = .Transparent
                 TheGetMapRequest.Version = Config.Services.ItemById(Config.ActServiceID).Version
-                Dim ThConex As OgcConnector.OgcConnection = Config.getConnection(Config.ActServiceID, OGCMaps.MapType.wms)
+                Dim ThConex As OgcConnector.OgcConnection = Config.getConnection(Config.ActServiceID, OGCMaps.MapType.WMS)
                 If IsNothing(ThConex) Then Return
 
                 Dim stURL As String = ThConex.Url

@@ -341,7 +341,7 @@ Public Class Asistant
         Next
         Dim MapMode As OGCMaps.MapMode
         If Me.rbFull.Checked Then
-            MapMode = OGCMaps.MapMode.FullMap
+            MapMode = OGCMaps.MapMode.Full
         Else
             MapMode = OGCMaps.MapMode.Tiled
         End If

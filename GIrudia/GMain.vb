@@ -244,9 +244,9 @@ Public Class GMain
 
     Private Sub mnuEdit_Click(sender As System.Object, e As System.EventArgs) Handles mnuEdit.Click
 
-        ' Only TMS_TML_NML and WMTS services have an editor; every other type is reported as
+        ' Only WMS and WMTS services have an editor; every other type is reported as
         ' locked.
-        If Config.Services.ItemById(Config.ActServiceID).Type = MapType.TMS_TML_NML Then
+        If Config.Services.ItemById(Config.ActServiceID).Type = MapType.WMS Then
 
             Dim editor As New MapEditor(Config.ActServiceID, Config.ActMapID)
             AddHandler editor.FormClosed, AddressOf MapChanged

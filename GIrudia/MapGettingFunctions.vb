@@ -205,7 +205,7 @@ Public Class MapGettingFunctions
             ' shown.
             If IsNothing(Connection) Then Return
 
-            If CType(Config.ActMap, OGCMaps.WMS).MapMode = OGCMaps.MapMode.Image Then
+            If CType(Config.ActMap, OGCMaps.WMS).MapMode = OGCMaps.MapMode.Full Then
                 getMapImage()
             Else
                 RequestTiles()

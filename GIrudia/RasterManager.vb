@@ -1,4 +1,3 @@
-Imports Aplicacion
 Imports System.IO
 Imports System.Reflection
 Imports System.Runtime.InteropServices
@@ -46,7 +45,7 @@ Public Class RasterManager
                             ' "<AppName>_plan" becomes ",,<AppName>_plan" and is found at index 2. The
                             ' prefix matches anywhere in the key, not only at its start.
                             Dim e = ",," & deR.Key
-                            If (e.IndexOf(Aplicacion.ConfigLoader.Config.AppName & "_") > 0) Then
+                            If (e.IndexOf(ConfigLoader.Config.AppName & "_") > 0) Then
                                 TryCast(trR.GetObject(deR.Value, OpenMode.ForWrite), RasterImageDef).Erase()
                                 sRast.Add(deR.Value)
                             End If
@@ -90,7 +89,7 @@ Public Class RasterManager
                 Dim imgId As ObjectId = RasterImageDef.GetImageDictionary(db)
                 If Not imgId.IsNull Then
                     Dim dict As DBDictionary = TryCast(tr.GetObject(imgId, OpenMode.ForRead), DBDictionary)
-                    If dict.Contains(Aplicacion.ConfigLoader.Config.AppName & "_" & RasterName) Then
+                    If dict.Contains(ConfigLoader.Config.AppName & "_" & RasterName) Then
                         bFind = True
                     End If
                 End If
@@ -219,11 +218,11 @@ Public Class RasterManager
         ' Use a unique image name derived from the filename. The "<AppName>_" prefix is what
         ' EraseRaster looks for, so every definition added here becomes removable by it; it is
         ' part of the name made unique, so no earlier definition is replaced.
-        Dim sImageName As String = RasterImageDef.SuggestName(imageDict, Aplicacion.ConfigLoader.Config.AppName & "_" & Path.GetFileName(imageFilespec))
+        Dim sImageName As String = RasterImageDef.SuggestName(imageDict, ConfigLoader.Config.AppName & "_" & Path.GetFileName(imageFilespec))
 
         ' Fallback name example: "C:\img\plan.png" gives "<AppName>_plan".
         If String.IsNullOrEmpty(sImageName) Then
-            sImageName = Aplicacion.ConfigLoader.Config.AppName & "_" & Path.GetFileNameWithoutExtension(imageFilespec)
+            sImageName = ConfigLoader.Config.AppName & "_" & Path.GetFileNameWithoutExtension(imageFilespec)
         End If
 
         imageDict.UpgradeOpen()

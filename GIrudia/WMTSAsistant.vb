@@ -18,7 +18,7 @@ Public Class WMTSAsistant
 
         ' Services is indexed from 1.
         For j As Integer = 1 To Config.Services.Count
-            If Config.Services.Item(j).Type = OGCMaps.MapType.eWMTS Then
+            If Config.Services.Item(j).Type = OGCMaps.MapType.WMTS Then
                 If Config.Services.Item(j).id < FirstWMTSdId Then
                     FirstWMTSdId = Config.Services.Item(j).id
                 End If
@@ -28,12 +28,12 @@ Public Class WMTSAsistant
                 End If
             End If
         Next
-        If Config.Services.ItemById(Config.ActServiceID).Type = OGCMaps.MapType.eWMTS Then
-            loadInfo(Config.getConnection(Config.ActServiceID, OGCMaps.MapType.eWMTS))
+        If Config.Services.ItemById(Config.ActServiceID).Type = OGCMaps.MapType.WMTS Then
+            loadInfo(Config.getConnection(Config.ActServiceID, OGCMaps.MapType.WMTS))
         ElseIf FirstWMTSdId < Integer.MaxValue Then
             ' The combo shows the URL of the service whose information is loaded.
             cbWMTS.Text = Config.Services.ItemById(FirstWMTSdId).URL
-            loadInfo(Config.getConnection(FirstWMTSdId, OGCMaps.MapType.eWMTS))
+            loadInfo(Config.getConnection(FirstWMTSdId, OGCMaps.MapType.WMTS))
         End If
 
         Me.Text = Config.Lang.getText4Key("Asistant")

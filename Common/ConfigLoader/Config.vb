@@ -187,13 +187,3 @@ Namespace ConfigLoader
         End Sub
     End Class
 End Namespace
-
-Namespace Aplicacion.ConfigLoader
-    Public NotInheritable Class Config
-        Public Shared ReadOnly Property AppName As String
-            Get
-                Return Global.ConfigLoader.Config.AppName
-            End Get
-        End Property
-    End Class
-End Namespace

@@ -23,9 +23,9 @@ Namespace OGCConnections
             Me.URL = url
             root = doc.Root
             Version = CStr(root.Attribute("version"))
-            Dim id As XElement = root.Element(ows + "ServiceIdentification")
-            Title = Txt(id, ows + "Title")
-            Abstract = Txt(id, ows + "Abstract")
+            Dim identification As XElement = root.Element(ows + "ServiceIdentification")
+            Title = Txt(identification, ows + "Title")
+            Abstract = Txt(identification, ows + "Abstract")
             Dim provider As XElement = root.Element(ows + "ServiceProvider")
             ContactOrganization = Txt(provider, ows + "ProviderName")
             Dim contact As XElement = provider?.Element(ows + "ServiceContact")
@@ -63,12 +63,12 @@ Namespace OGCConnections
         Public Function GetTileMatrixSet(identifier As String) As WMTSTileMatrixSet
             Dim e As XElement = root.Element(wmts + "Contents").Elements(wmts + "TileMatrixSet").FirstOrDefault(Function(t) Txt(t, ows + "Identifier") = identifier)
             If e Is Nothing Then Return Nothing
-            Dim tms As New WMTSTileMatrixSet With {.Identifier = identifier, .SupportedCRS = Txt(e, ows + "SupportedCRS")}
+            Dim matrixSet As New WMTSTileMatrixSet With {.Identifier = identifier, .SupportedCRS = Txt(e, ows + "SupportedCRS")}
             For Each m As XElement In e.Elements(wmts + "TileMatrix")
                 Dim corner() As String = Txt(m, wmts + "TopLeftCorner").Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                 ' EPSG:4326 sets give the corner latitude first.
-                If tms.SupportedCRS.EndsWith(":4326") Then corner = {corner(1), corner(0)}
-                tms.Matrices.Add(New WMTSTileMatrix With {
+                If matrixSet.SupportedCRS.EndsWith(":4326") Then corner = {corner(1), corner(0)}
+                matrixSet.Matrices.Add(New WMTSTileMatrix With {
                     .Identifier = Txt(m, ows + "Identifier"),
                     .ScaleDenominator = Double.Parse(Txt(m, wmts + "ScaleDenominator"), CultureInfo.InvariantCulture),
                     .TopLeftX = Double.Parse(corner(0), CultureInfo.InvariantCulture),
@@ -76,7 +76,7 @@ Namespace OGCConnections
                     .TileWidth = CInt(Txt(m, wmts + "TileWidth")), .TileHeight = CInt(Txt(m, wmts + "TileHeight")),
                     .MatrixWidth = CInt(Txt(m, wmts + "MatrixWidth")), .MatrixHeight = CInt(Txt(m, wmts + "MatrixHeight"))})
             Next
-            Return tms
+            Return matrixSet
         End Function
 
         ''' <summary>

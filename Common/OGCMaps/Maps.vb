@@ -138,9 +138,9 @@ Namespace OGCMaps
             Get
                 If source Is Nothing Then
                     Dim info As OGCConnections.WMTSServiceInfo = Config.getConnection(serviceId, MapType.WMTS)
-                    Dim set_ As OGCConnections.WMTSTileMatrixSet = info.GetTileMatrixSet(SRS)
-                    Dim schema As New TileSchema With {.Srs = set_.SupportedCRS, .Format = ImageFormat}
-                    For Each m As OGCConnections.WMTSTileMatrix In set_.Matrices
+                    Dim matrixSet As OGCConnections.WMTSTileMatrixSet = info.GetTileMatrixSet(SRS)
+                    Dim schema As New TileSchema With {.Srs = matrixSet.SupportedCRS, .Format = ImageFormat}
+                    For Each m As OGCConnections.WMTSTileMatrix In matrixSet.Matrices
                         ' A pixel is 0.28 mm at the matrix's scale; the units are metres.
                         schema.Resolutions.Add(m.Identifier, New Resolution(m.Identifier, m.ScaleDenominator * 0.00028, m.TopLeftX, m.TopLeftY,
                                                                             m.TileWidth, m.TileHeight, m.MatrixWidth, m.MatrixHeight))

@@ -1,22 +1,17 @@
 Imports ConfigLoader
 
 Namespace OGCMaps
-    ''' <summary>The kind of a service. eWMTS and TMS_TML_NML are other spellings of WMTS and WMS.</summary>
+    ''' <summary>The kind of a service.</summary>
     Public Enum MapType
         WMS = 0
-        TMS_TML_NML = 0
         WMTS = 1
-        eWMTS = 1
         TMS = 2
     End Enum
 
     ''' <summary>How a WMS map is requested: by tiles, or as one image of the whole view.</summary>
     Public Enum MapMode
         Tiled = 0
-        FullMap = 1
         Full = 1
-        Image = 1
-        DirectAccessMode = 1
     End Enum
 
     ''' <summary>The services of the settings file, in file order; Item is 1-based.</summary>
