@@ -27,16 +27,16 @@ Friend Class BulgePolyJig
     Private Class JigFilter
         Implements IMessageFilter
 
-        Private WM_RIGHTCLICK As Integer
+        Private WM_RBUTTONDOWN As Integer
 
         Public Sub New()
 
             ' &H204 is the Win32 right-button-down message.
-            WM_RIGHTCLICK = &H204
+            WM_RBUTTONDOWN = &H204
         End Sub
 
         Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
-            If m.Msg = WM_RIGHTCLICK Then
+            If m.Msg = WM_RBUTTONDOWN Then
 
                  ' ensure the command line does not prompt and wait for right clicks
                 Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(vbCrLf)

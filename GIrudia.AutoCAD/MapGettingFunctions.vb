@@ -28,7 +28,7 @@ Public Class MapGettingFunctions
         Public Active As Boolean
         Public URL As String
         Public ArchivoSalida As String
-        Public Canelled As Boolean = False
+        Public Cancelled As Boolean = False
         Public TheGetter As GetterClass
     End Class
 
@@ -364,14 +364,14 @@ Public Class MapGettingFunctions
     End Sub
 
     ''' <summary>
-    ''' Slots stay Active, so in-flight downloads still complete. Canelled makes the completion
+    ''' Slots stay Active, so in-flight downloads still complete. Cancelled makes the completion
     ''' handlers release the slot without drawing, and launchRequest clears the flag when the slot
     ''' is reused.
     ''' </summary>
     Private Sub CancelRequests()
         ColPeticiones.Clear()
         For rcIdx = 0 To Recuests.GetUpperBound(0)
-            Recuests(rcIdx).Canelled = True
+            Recuests(rcIdx).Cancelled = True
         Next
     End Sub
 
@@ -396,7 +396,7 @@ Public Class MapGettingFunctions
             launchRequest()
             Return
         End If
-        Re.Canelled = False
+        Re.Cancelled = False
 
         Re.Active = True
         ' Collection indices start at 1, so Item(1) is the oldest queued entry. GetType Is
@@ -585,7 +585,7 @@ Public Class MapGettingFunctions
         ' so the slot-release block is jumped over.
         If IsNothing(ActRecuest) Then
             GoTo PendingTiles
-        ElseIf ActRecuest.Canelled Then
+        ElseIf ActRecuest.Cancelled Then
             GoTo CanelledTile
         End If
 
@@ -649,7 +649,7 @@ PendingTiles:
 
         If IsNothing(ActRecuest) Then
             Return False
-        ElseIf ActRecuest.Canelled Then
+        ElseIf ActRecuest.Cancelled Then
             GoTo CanelledTile
         End If
 

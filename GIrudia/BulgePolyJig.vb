@@ -32,11 +32,11 @@ Class BulgePolyJig
         ''' <summary>
         ''' &amp;H204 is the Windows right-button-down message.
         ''' </summary>
-        Dim WM_RIGHTCLICK As Integer = &H204
+        Dim WM_RBUTTONDOWN As Integer = &H204
 
         Function PreFilterMessage(ByRef m As Message) As Boolean _
         Implements IMessageFilter.PreFilterMessage
-            If m.Msg = WM_RIGHTCLICK Then
+            If m.Msg = WM_RBUTTONDOWN Then
                 'cancel right-click by pre-filtering message
                 ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(vbCrLf)
                 ' Returning True drops the message, so a right click never reaches the editor.
@@ -97,26 +97,26 @@ Class BulgePolyJig
             jigOpts.Message = vbLf & ConfigLoader.Config.Lang.getText4Key("TerrainProfile.LineStart")
         ElseIf line.NumberOfVertices > 1 Then
             Dim msg As String = vbLf & ConfigLoader.Config.Lang.getText4Key("TerrainProfile.LineNextOrUndo")
-            Dim keyw As String = ConfigLoader.Config.Lang.getText4Key("TerrainProfile.Keyword")
-            jigOpts.SetMessageAndKeywords(msg, keyw)
+            Dim keyword As String = ConfigLoader.Config.Lang.getText4Key("TerrainProfile.Keyword")
+            jigOpts.SetMessageAndKeywords(msg, keyword)
         Else : Return SamplerStatus.Cancel
         End If
 
-        Dim dres As PromptPointResult = prompts.AcquirePoint(jigOpts)
+        Dim pointResult As PromptPointResult = prompts.AcquirePoint(jigOpts)
 
-        If dres.Status = PromptStatus.Keyword Then
+        If pointResult.Status = PromptStatus.Keyword Then
             ' Case-insensitive match. Any other keyword still returns OK without setting the undo
             ' flag.
-            If dres.StringResult.ToUpper = ConfigLoader.Config.Lang.getText4Key("TerrainProfile.Keyword").ToUpper Then
+            If pointResult.StringResult.ToUpper = ConfigLoader.Config.Lang.getText4Key("TerrainProfile.Keyword").ToUpper Then
                 _isUndoing = True
             End If
             Return SamplerStatus.OK
-        ElseIf dres.Status = PromptStatus.OK Then
+        ElseIf pointResult.Status = PromptStatus.OK Then
             ' The same point as the last sample skips the redraw.
-            If _tempPoint = dres.Value Then
+            If _tempPoint = pointResult.Value Then
                 Return SamplerStatus.NoChange
             Else
-                _tempPoint = dres.Value
+                _tempPoint = pointResult.Value
                 Return SamplerStatus.OK
             End If
         Else : Return SamplerStatus.Cancel

@@ -1,6 +1,6 @@
 Module DocHandlers
     Private tmr As System.Windows.Forms.Timer = Nothing
-    Private tmrO
+    Private timerDocument
     Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Integer) As Short
 
 
@@ -38,19 +38,19 @@ Module DocHandlers
     Public Sub cmdEnded(o As Object, e As ZwSoft.ZwCAD.ApplicationServices.CommandEventArgs)
 
         If ConfigLoader.Config.AutoRequest Then
-            Dim mg As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
-            Dim xmg As MapGettingFunctions = getDocMapGetter(Nothing, o, Threading.SynchronizationContext.Current)
+            Dim activeGetter As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
+            Dim senderGetter As MapGettingFunctions = getDocMapGetter(Nothing, o, Threading.SynchronizationContext.Current)
 
-            If Not IsNothing(mg) Then
-                If Not IsNothing(xmg) Then
+            If Not IsNothing(activeGetter) Then
+                If Not IsNothing(senderGetter) Then
                     ' Refresh only when the event's document is the active document. Other open
                     ' drawings keep their map until activated.
-                    If mg.Equals(xmg) Then
+                    If activeGetter.Equals(senderGetter) Then
                         Try
                             ' Only these two commands trigger a refresh. Errors are swallowed so
                             ' that a failed request cannot disturb the command that just ended.
                             If e.GlobalCommandName = "ZOOM" Or e.GlobalCommandName = "MAPUICMDPICKSET" Then
-                                getDocMapGetter(Nothing, o, Threading.SynchronizationContext.Current).GetBG(True)
+                                senderGetter.GetBG(True)
                             End If
                         Catch ex As Exception
                         End Try
@@ -63,19 +63,18 @@ Module DocHandlers
 
     Public Sub cmdPointed(o As Object, e As ZwSoft.ZwCAD.EditorInput.PointMonitorEventArgs)
         If ConfigLoader.Config.AutoRequest Then
-            Dim mg As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
-            Dim xmg As MapGettingFunctions = getDocMapGetter(Nothing, CType(o, ZwSoft.ZwCAD.EditorInput.Editor).Document, Threading.SynchronizationContext.Current)
+            Dim activeGetter As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
+            Dim senderGetter As MapGettingFunctions = getDocMapGetter(Nothing, CType(o, ZwSoft.ZwCAD.EditorInput.Editor).Document, Threading.SynchronizationContext.Current)
 
-            If Not IsNothing(mg) Then
-                If Not IsNothing(xmg) Then
-                    If mg.Equals(xmg) Then
-                        Dim mgg As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
+            If Not IsNothing(activeGetter) Then
+                If Not IsNothing(senderGetter) Then
+                    If activeGetter.Equals(senderGetter) Then
                         Try
                             ' On an unchanged layout that is not model, paper space being active
                             ' (CVPORT 1) means the map view has not moved, so nothing is
                             ' requested.
-                            If mgg.oldSpace = ZwSoft.ZwCAD.DatabaseServices.LayoutManager.Current.CurrentLayout Then
-                                If Not String.Equals(mgg.oldSpace, "model", StringComparison.InvariantCultureIgnoreCase) Then
+                            If activeGetter.oldSpace = ZwSoft.ZwCAD.DatabaseServices.LayoutManager.Current.CurrentLayout Then
+                                If Not String.Equals(activeGetter.oldSpace, "model", StringComparison.InvariantCultureIgnoreCase) Then
                                     If ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("CVPORT") = 1 Then
                                         Exit Sub
                                     End If
@@ -83,18 +82,18 @@ Module DocHandlers
                             Else
                                 ' A layout switch is recorded and then always falls through to the
                                 ' size and box comparison.
-                                mgg.oldSpace = ZwSoft.ZwCAD.DatabaseServices.LayoutManager.Current.CurrentLayout
+                                activeGetter.oldSpace = ZwSoft.ZwCAD.DatabaseServices.LayoutManager.Current.CurrentLayout
                             End If
 
-                            Dim xp As New ExtensionPeticion(ConfigLoader.Config.getServiceBox(), ConfigLoader.Config.ActSRID)
+                            Dim peticion As New ExtensionPeticion(ConfigLoader.Config.getServiceBox(), ConfigLoader.Config.ActSRID)
 
                             ' The box is compared as its "; " joined text. The stored values are
                             ' updated only after the request, so an exception leaves them as they
                             ' were.
-                            If mgg.oldSize <> xp.ViewSize Or mgg.oldBox <> xp.Box.toString("; ") Then
-                                mgg.GetBG(True)
-                                mgg.oldSize = xp.ViewSize
-                                mgg.oldBox = xp.Box.toString("; ")
+                            If activeGetter.oldSize <> peticion.ViewSize Or activeGetter.oldBox <> peticion.Box.toString("; ") Then
+                                activeGetter.GetBG(True)
+                                activeGetter.oldSize = peticion.ViewSize
+                                activeGetter.oldBox = peticion.Box.toString("; ")
                             End If
                         Catch ex As Exception
 
@@ -107,21 +106,21 @@ Module DocHandlers
 
     Public Sub viewChanged(o As Object, e As System.EventArgs)
         If ConfigLoader.Config.AutoRequest Then
-            Dim mg As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
+            Dim activeGetter As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
 
-            Dim xmg As MapGettingFunctions = getDocMapGetter(Nothing, o, Threading.SynchronizationContext.Current)
-            If Not IsNothing(mg) Then
-                If Not IsNothing(xmg) Then
-                    If mg.Equals(xmg) Then
+            Dim senderGetter As MapGettingFunctions = getDocMapGetter(Nothing, o, Threading.SynchronizationContext.Current)
+            If Not IsNothing(activeGetter) Then
+                If Not IsNothing(senderGetter) Then
+                    If activeGetter.Equals(senderGetter) Then
 
                         ' Here the paper space skip applies on any unchanged layout, model
                         ' included.
-                        If mg.oldSpace = ZwSoft.ZwCAD.DatabaseServices.LayoutManager.Current.CurrentLayout Then
+                        If activeGetter.oldSpace = ZwSoft.ZwCAD.DatabaseServices.LayoutManager.Current.CurrentLayout Then
                             If ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("CVPORT") = 1 Then
                                 Exit Sub
                             End If
                         End If
-                        mg.oldSpace = ZwSoft.ZwCAD.DatabaseServices.LayoutManager.Current.CurrentLayout
+                        activeGetter.oldSpace = ZwSoft.ZwCAD.DatabaseServices.LayoutManager.Current.CurrentLayout
 
                         Try
                             'obten mapa en activo
@@ -129,7 +128,7 @@ Module DocHandlers
                                 ' The document is captured only when the timer is created. Later
                                 ' view changes while it is pending only restart the count and keep
                                 ' the first document.
-                                tmrO = o
+                                timerDocument = o
                                 'New temporizador
                                 tmr = New Windows.Forms.Timer With {.Interval = 500}
                                 AddHandler tmr.Tick, AddressOf tmrTick
@@ -157,12 +156,12 @@ Module DocHandlers
                         If GetAsyncKeyState(System.Windows.Forms.Keys.XButton2) = 0 Then
                             ' Stop first so that no further tick fires while the map request runs.
                             tmr.Stop()
-                            Dim mg As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
-                            Dim xmg As MapGettingFunctions = getDocMapGetter(Nothing, tmrO, Threading.SynchronizationContext.Current)
-                            If Not IsNothing(mg) Then
-                                If Not IsNothing(xmg) Then
-                                    If mg.Equals(xmg) Then
-                                        xmg.GetBG(True)
+                            Dim activeGetter As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
+                            Dim senderGetter As MapGettingFunctions = getDocMapGetter(Nothing, timerDocument, Threading.SynchronizationContext.Current)
+                            If Not IsNothing(activeGetter) Then
+                                If Not IsNothing(senderGetter) Then
+                                    If activeGetter.Equals(senderGetter) Then
+                                        senderGetter.GetBG(True)
                                     End If
                                 End If
                             End If
@@ -170,7 +169,7 @@ Module DocHandlers
                             ' a fresh countdown for whichever document raises it.
                             tmr.Dispose()
                             tmr = Nothing
-                            tmrO = Nothing
+                            timerDocument = Nothing
                         End If
                     End If
                 End If
@@ -185,7 +184,7 @@ Module DocHandlers
         AppActivate(ZwSoft.ZwCAD.ApplicationServices.Application.MainWindow.Text)
 
         If Not IsNothing(ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument) Then
-            ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.SendStringToExecute(Chr(27), False, True, False)
+            ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.SendStringToExecute(vbEsc, False, True, False)
         End If
 
     End Sub

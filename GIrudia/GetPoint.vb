@@ -24,7 +24,7 @@ Module GetPoint
                 X = res.Value.X
                 Y = res.Value.Y
             End If
-            Application.DocumentManager.MdiActiveDocument.SendStringToExecute(Chr(27), False, True, False)
+            Application.DocumentManager.MdiActiveDocument.SendStringToExecute(vbEsc, False, True, False)
 
         Catch ex As Exception
         End Try

@@ -31,7 +31,7 @@ Public Class MapGettingFunctions
 
     ''' <summary>
     ''' One download slot. Active stays True from launch until the tile is placed or fails.
-    ''' Canelled is set by CancelRequests so that a late completion is dropped without placing
+    ''' Cancelled is set by CancelRequests so that a late completion is dropped without placing
     ''' its file.
     ''' </summary>
     Private Class Recuest
@@ -41,7 +41,7 @@ Public Class MapGettingFunctions
         Public Active As Boolean
         Public URL As String
         Public ArchivoSalida As String
-        Public Canelled As Boolean = False
+        Public Cancelled As Boolean = False
         Public TheGetter As GetterClass
     End Class
 
@@ -119,8 +119,8 @@ Public Class MapGettingFunctions
         End Using
 
         ' The delegate is kept in a field so Dispose detaches the same handler it attached.
-        eh = AddressOf DocHandlers.viewChanged
-        AddHandler MyDoc.ViewChanged, eh
+        viewChangedHandler = AddressOf DocHandlers.viewChanged
+        AddHandler MyDoc.ViewChanged, viewChangedHandler
 
     End Sub
 
@@ -129,7 +129,7 @@ Public Class MapGettingFunctions
     ''' teardown. The slots get fresh Recuest objects with no getter, and GetBG builds new ones.
     ''' </summary>
     Public Sub Dispose()
-        RemoveHandler MyDoc.ViewChanged, eh
+        RemoveHandler MyDoc.ViewChanged, viewChangedHandler
         RemoveBG()
         ColPeticiones.Clear()
         MyDoc = Nothing
@@ -234,9 +234,8 @@ Public Class MapGettingFunctions
         ' pixels gives 2.6.
         Dim resolution As Double = 1.3 * (peticion.Box.XMax - peticion.Box.XMin) / peticion.Largura
 
-        Dim t2 = CType(Config.ActMap, OGCMaps.WMTS)
-        Dim resultCurrent As String = Utilities.GetNearestLevel(t2.tileSource.Schema.Resolutions, resolution)
-        Dim tiles As New List(Of TileInfo)(t2.tileSource.Schema.GetTileInfos(extent, resultCurrent))
+        Dim resultCurrent As String = Utilities.GetNearestLevel(map.tileSource.Schema.Resolutions, resolution)
+        Dim tiles As New List(Of TileInfo)(map.tileSource.Schema.GetTileInfos(extent, resultCurrent))
 
         If tiles.Count = 0 Then
             lbUpdating.Visible = False
@@ -275,13 +274,13 @@ Public Class MapGettingFunctions
 
         lbUpdating.Visible = ColPeticiones.Count > 0
 
-        Dim i1 As Integer = 0
+        Dim launched As Integer = 0
 
-        ' launchRequest dequeues one tile per call, so Count falls as i1 rises. With 3 tiles
+        ' launchRequest dequeues one tile per call, so Count falls as launched rises. With 3 tiles
         ' queued and a limit of 4, two start here and the third waits for a completion
         ' handler.
-        Do While i1 < Config.NumConcurrentRequests And i1 < ColPeticiones.Count
-            i1 += 1
+        Do While launched < Config.NumConcurrentRequests And launched < ColPeticiones.Count
+            launched += 1
             launchRequest()
         Loop
 
@@ -296,9 +295,8 @@ Public Class MapGettingFunctions
 
         Dim resolution As Double = 1.3 * (peticion.Box.XMax - peticion.Box.XMin) / peticion.Largura
 
-        Dim t2 = CType(Config.ActMap, OGCMaps.TMS)
-        Dim resultCurrent As String = Utilities.GetNearestLevel(t2.tileSource.Schema.Resolutions, resolution)
-        Dim tiles As New List(Of TileInfo)(t2.tileSource.Schema.GetTileInfos(extent, resultCurrent))
+        Dim resultCurrent As String = Utilities.GetNearestLevel(map.tileSource.Schema.Resolutions, resolution)
+        Dim tiles As New List(Of TileInfo)(map.tileSource.Schema.GetTileInfos(extent, resultCurrent))
 
         If tiles.Count = 0 Then
             lbUpdating.Visible = False
@@ -327,10 +325,10 @@ Public Class MapGettingFunctions
         Next i
 
         lbUpdating.Visible = ColPeticiones.Count > 0
-        Dim i1 As Integer = 0
+        Dim launched As Integer = 0
 
-        Do While i1 < Config.NumConcurrentRequests And i1 < ColPeticiones.Count
-            i1 += 1
+        Do While launched < Config.NumConcurrentRequests And launched < ColPeticiones.Count
+            launched += 1
             launchRequest()
         Loop
 
@@ -377,7 +375,7 @@ Public Class MapGettingFunctions
             CancelRequests()
         End If
         For i As Integer = 0 To MyTiles.GetUpperBound(0)
-            If Not YaPendiente(MyTiles(i)) Then ColPeticiones.Add(MyTiles(i), CStr(MyTiles(i).TileScale & "-" & MyTiles(i).TileCol & "-" & MyTiles(i).TileRow))
+            If Not YaPendiente(MyTiles(i)) Then ColPeticiones.Add(MyTiles(i), MyTiles(i).TileScale & "-" & MyTiles(i).TileCol & "-" & MyTiles(i).TileRow)
 
             If Config.Debugging Then
                 lbUpdating.Text = "Tiles a cargar: " & CStr(ColPeticiones.Count)
@@ -387,10 +385,10 @@ Public Class MapGettingFunctions
 
         Next
         lbUpdating.Visible = ColPeticiones.Count > 0
-        Dim i1 As Integer = 0
+        Dim launched As Integer = 0
 
-        Do While i1 < Config.NumConcurrentRequests And i1 < ColPeticiones.Count
-            i1 += 1
+        Do While launched < Config.NumConcurrentRequests And launched < ColPeticiones.Count
+            launched += 1
             launchRequest()
         Loop
 
@@ -399,11 +397,11 @@ Public Class MapGettingFunctions
     Private Sub CancelRequests()
         ColPeticiones.Clear()
         For i = 0 To Recuests.GetUpperBound(0)
-            Recuests(i).Canelled = True
+            Recuests(i).Cancelled = True
         Next
     End Sub
-    Private Function YaPendiente(ByVal TileInfo As Tile) As Boolean
-        Dim TileName As String = CStr(TileInfo.TileScale & "-" & TileInfo.TileCol & "-" & TileInfo.TileRow)
+    Private Function YaPendiente(ByVal wmsTile As Tile) As Boolean
+        Dim TileName As String = wmsTile.TileScale & "-" & wmsTile.TileCol & "-" & wmsTile.TileRow
         If RasterManager.RasterExists(TileName, Nothing) Then Return True
         Return ColPeticiones.Contains(TileName)
     End Function
@@ -424,7 +422,7 @@ Public Class MapGettingFunctions
                 launchRequest()
                 Exit Sub
             End If
-            Re.Canelled = False
+            Re.Cancelled = False
 
             Re.Active = True
 
@@ -482,7 +480,7 @@ Public Class MapGettingFunctions
             Re.Tile = Nothing
             Re.TMSTile = Nothing
             If Config.Debugging Then
-                lbUpdating.Text = lbUpdating.Text.Split(CChar(":"))(0) & ": " & CStr(ColPeticiones.Count)
+                lbUpdating.Text = lbUpdating.Text.Split(":"c)(0) & ": " & CStr(ColPeticiones.Count)
                 lbUpdating.Refresh()
             End If
 
@@ -509,7 +507,7 @@ Public Class MapGettingFunctions
             ' The extension comes from the MIME type. "image/png; mode=8bit" gives "png".
             format = CType(map, OGCMaps.WMS).ImageFormat.Split("/"c)(1).Split(";"c)(0)
         ElseIf Not IsNothing(Re.TMSTile) Then
-            If CType(map, Object).GetType Is GetType(OGCMaps.WMTS) Then
+            If TypeOf map Is OGCMaps.WMTS Then
 
                 format = CType(map, OGCMaps.WMTS).tileSource.Schema.Format
                 format = format.Substring(format.LastIndexOf("/") + 1)
@@ -530,8 +528,7 @@ Public Class MapGettingFunctions
                 request = New OgcConnector.OgcMapRequest With {.Width = Re.Tile.TileWidth, .Height = Re.Tile.TileHeight}
                 request.BoundingBox = New OgcConnector.BoundingBox(Re.Tile.XMin, Re.Tile.YMin, Re.Tile.XMax, Re.Tile.YMax, Config.ActMap.SRS)
 
-                Dim lastIndex = mapWMS.Layers.Count
-                For i = 1 To lastIndex
+                For i = 1 To mapWMS.Layers.Count
                     request.Layers.Add(mapWMS.Layers.Item(i).Name)
                     request.Styles.Add(mapWMS.Layers.Item(i).StyleName)
                 Next i
@@ -552,7 +549,7 @@ Public Class MapGettingFunctions
                 End If
 
             ElseIf Not IsNothing(Re.TMSTile) Then
-                If CType(map, Object).GetType Is GetType(OGCMaps.WMTS) Then
+                If TypeOf map Is OGCMaps.WMTS Then
                     myUrl = CType(map, OGCMaps.WMTS).tileSource.GetUri(Re.TMSTile).AbsoluteUri
                 Else
                     myUrl = CType(map, OGCMaps.TMS).tileSource.GetUri(Re.TMSTile).AbsoluteUri
@@ -619,7 +616,7 @@ Public Class MapGettingFunctions
 
 
         If Not IsNothing(Re) Then
-            If Not Re.Canelled Then
+            If Not Re.Cancelled Then
 
                 If Not IsNothing(Tile) Then
 
@@ -639,7 +636,7 @@ Public Class MapGettingFunctions
                 End If
 
                 If Config.Debugging Then
-                    lbUpdating.Text = lbUpdating.Text.Split(CChar(":"))(0) & ": " & CStr(ColPeticiones.Count)
+                    lbUpdating.Text = lbUpdating.Text.Split(":"c)(0) & ": " & CStr(ColPeticiones.Count)
                     lbUpdating.Refresh()
 
                 End If
@@ -681,11 +678,11 @@ Public Class MapGettingFunctions
 
         If IsNothing(Re) Then Return False
         ' Failures of cancelled requests are not reported.
-        If Not Re.Canelled Then
+        If Not Re.Cancelled Then
             Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(Config.Lang.getText4Key("main.ERROR.getTile") & "(" & CStr(ErrorCode) & ")")
             DocHandlers.CancelCommands()
             If Config.Debugging Then
-                lbUpdating.Text = lbUpdating.Text.Split(CChar(":"))(0) & ": " & CStr(ColPeticiones.Count)
+                lbUpdating.Text = lbUpdating.Text.Split(":"c)(0) & ": " & CStr(ColPeticiones.Count)
                 lbUpdating.Refresh()
             End If
             If ColPeticiones.Count = 0 Then
@@ -752,19 +749,19 @@ Public Class MapGettingFunctions
     ''' units per pixel unchanged. A 256-pixel tile over 512 units moves each edge out by 2
     ''' units and becomes 258 pixels over 516 units.
     ''' </summary>
-    Private Sub tileInflate(ByRef TileInfo As Tile)
+    Private Sub tileInflate(ByRef wmsTile As Tile)
 
         Dim dist As Double = 0
 
-        dist = (TileInfo.XMax - TileInfo.XMin) / TileInfo.TileWidth
-        TileInfo.TileWidth += 2
-        TileInfo.XMin -= dist
-        TileInfo.XMax += dist
+        dist = (wmsTile.XMax - wmsTile.XMin) / wmsTile.TileWidth
+        wmsTile.TileWidth += 2
+        wmsTile.XMin -= dist
+        wmsTile.XMax += dist
 
-        dist = (TileInfo.YMax - TileInfo.YMin) / TileInfo.TileHeight
-        TileInfo.TileHeight += 2
-        TileInfo.YMin -= dist
-        TileInfo.YMax += dist
+        dist = (wmsTile.YMax - wmsTile.YMin) / wmsTile.TileHeight
+        wmsTile.TileHeight += 2
+        wmsTile.YMin -= dist
+        wmsTile.YMax += dist
 
     End Sub
 
@@ -791,13 +788,11 @@ Public Class MapGettingFunctions
         End If
         Dim sourceWMS As OGCMaps.WMS = CType(Config.ActMap, OGCMaps.WMS)
         Dim request As OgcConnector.OgcMapRequest
-        Dim screenSize As Point2d = CType(Application.GetSystemVariable("SCREENSIZE"), Point2d)
         request = New OgcConnector.OgcMapRequest
         request.Width = CInt(Ancho)
         request.Height = CInt(Largo)
         request.BoundingBox = New OgcConnector.BoundingBox(XMin, YMin, XMax, YMax, Config.ActMap.SRS)
-        Dim lastIndex = sourceWMS.Layers.Count
-        For i = 1 To lastIndex
+        For i = 1 To sourceWMS.Layers.Count
             request.Layers.Add(sourceWMS.Layers.Item(i).Name)
             request.Styles.Add(sourceWMS.Layers.Item(i).StyleName)
         Next i
@@ -843,7 +838,7 @@ Public Class MapGettingFunctions
 
     Private ceh As CommandEventHandler
     Private pmeh As PointMonitorEventHandler
-    Private eh As EventHandler
+    Private viewChangedHandler As EventHandler
 
 
 End Class

@@ -38,30 +38,29 @@ Public Class RasterManager
 
                     If Not imgId.IsNull Then
                         Dim dict As DBDictionary = TryCast(trR.GetObject(imgId, OpenMode.ForWrite), DBDictionary)
-                        Dim sRast As New List(Of Object)
-                        For Each deR As System.Collections.DictionaryEntry In dict
+                        Dim erasedDefIds As New List(Of Object)
+                        For Each entry As System.Collections.DictionaryEntry In dict
                             ' The two leading commas put any match at index 2 or later, so a key that
                             ' begins with "<AppName>_" passes the "> 0" test. For example,
                             ' "<AppName>_plan" becomes ",,<AppName>_plan" and is found at index 2. The
                             ' prefix matches anywhere in the key, not only at its start.
-                            Dim e = ",," & deR.Key
-                            If (e.IndexOf(ConfigLoader.Config.AppName & "_") > 0) Then
-                                TryCast(trR.GetObject(deR.Value, OpenMode.ForWrite), RasterImageDef).Erase()
-                                sRast.Add(deR.Value)
+                            Dim paddedKey = ",," & entry.Key
+                            If (paddedKey.IndexOf(ConfigLoader.Config.AppName & "_") > 0) Then
+                                TryCast(trR.GetObject(entry.Value, OpenMode.ForWrite), RasterImageDef).Erase()
+                                erasedDefIds.Add(entry.Value)
                             End If
                         Next
                         ' Entries are removed only after the loop, so the dictionary is not changed
                         ' while it is being enumerated.
-                        While sRast.Count > 0
-                            dict.Remove(sRast(0))
-                            sRast.Remove(sRast(0))
+                        While erasedDefIds.Count > 0
+                            dict.Remove(erasedDefIds(0))
+                            erasedDefIds.Remove(erasedDefIds(0))
                         End While
 
                     End If
 
                     trR.Commit()
                 End Using
-                trR.Dispose()
             End Using
         Finally
             Locked = False
@@ -96,7 +95,6 @@ Public Class RasterManager
                 tr.Commit()
             End Using
             lock.Dispose()
-            tr.Dispose()
         Catch ex As System.Exception
         End Try
         Locked = False

@@ -58,18 +58,18 @@ Public Class TileMatrix
         Else
             Dim dist As Double
             ' Length of the left edge divided by its degree span gives metres per degree.
-            dist = distancia2(TopLeftPointX, TopLeftPointY, TopLeftPointX, BottomRightPointY)
+            dist = distancia(TopLeftPointX, TopLeftPointY, TopLeftPointX, BottomRightPointY)
             'grados grados /piexeles -->grados/pixel
             'pixeles/grados==pixeles*metros/grados
             Return dist / Math.Abs((BottomRightPointY - TopLeftPointY))
         End If
     End Function
 
-    Private Function distancia2(ByVal lon1 As Double, ByVal lat1 As Double, ByVal lon2 As Double, ByVal lat2 As Double) As Double
-        Dim pi As Double = 0.01745329
-        Dim radio As Double = 57.29577951
+    Private Function distancia(ByVal lon1 As Double, ByVal lat1 As Double, ByVal lon2 As Double, ByVal lat2 As Double) As Double
+        Dim degToRad As Double = 0.01745329
+        Dim radToDeg As Double = 57.29577951
         Dim dlon As Double = (lon1 - lon2)
-        Dim distance As Double = Math.Acos(Math.Sin(lat1 * pi) * Math.Sin(lat2 * pi) + Math.Cos(lat1 * pi) * Math.Cos(lat2 * pi) * Math.Cos(dlon * pi)) * radio * 111.302 * 1000
+        Dim distance As Double = Math.Acos(Math.Sin(lat1 * degToRad) * Math.Sin(lat2 * degToRad) + Math.Cos(lat1 * degToRad) * Math.Cos(lat2 * degToRad) * Math.Cos(dlon * degToRad)) * radToDeg * 111.302 * 1000
         Return distance
     End Function
 

@@ -8,7 +8,7 @@ Module ToolbarAndRibbonManager
     Private _identifyInfos As List(Of IdentifyInfo) = Nothing
     Private WithEvents _identControl As ctlIdentificationsManager = Nothing
     Private _tab As RibbonTab = Nothing
-    Private aplyingChanges As Boolean = False
+    Private applyingChanges As Boolean = False
 
     Friend Sub ShowToolbarOrRibbon(Optional activateRibbon As Boolean = False)
         ' MENUBAR = 1 means the classic menu is on, so the toolbar is used instead of the ribbon.
@@ -88,9 +88,9 @@ Module ToolbarAndRibbonManager
         If Not IsNothing(MenuGroups) Then
             For j As Integer = 0 To MenuGroups.Count - 1
                 If Application.MenuGroups.Item(j).MenuFileName.ToUpper.IndexOf("\G-IRUDIA_3.") > 0 Then
-                    Dim MnuG As Object = MenuGroups.Item(j)
-                    For i = 0 To MnuG.Toolbars.Count - 1
-                        MnuG.Toolbars.Item(i).Visible() = False
+                    Dim menuGroup As Object = MenuGroups.Item(j)
+                    For i = 0 To menuGroup.Toolbars.Count - 1
+                        menuGroup.Toolbars.Item(i).Visible() = False
                     Next
                 End If
             Next
@@ -119,7 +119,7 @@ Module ToolbarAndRibbonManager
 
         Public Sub Execute(parameter As Object) Implements ICommand.Execute
             ' Execute does nothing while toggle states are being changed in code.
-            If Not ToolbarAndRibbonManager.aplyingChanges Then
+            If Not ToolbarAndRibbonManager.applyingChanges Then
                 Dim btn As RibbonToggleButton = TryCast(parameter, RibbonToggleButton)
                 If Not IsNothing(btn) Then
                     If btn.IsChecked Then
@@ -132,7 +132,7 @@ Module ToolbarAndRibbonManager
                     If Not IsNothing(btn2) Then
                         ' The dispatch keys must match the trimmed command strings given to
                         ' GetRibbonButton.
-                        Select Case parameter.CommandParameter
+                        Select Case btn2.CommandParameter
                             Case "G-Irudia"
                                 G_Irudia.MyCommands.GIr()
                             Case "G-Irudia-GetFullBG"
@@ -148,7 +148,7 @@ Module ToolbarAndRibbonManager
                                 ' RibbonButton; toggle buttons are handled above.
                                 _identControl.ActivateInfo(btn2.Tag)
                             Case Else
-                                MsgBox("Method '" & parameter.CommandParameter & "' not supported", 48, "G-Irudia")
+                                MsgBox("Method '" & btn2.CommandParameter & "' not supported", MsgBoxStyle.Exclamation, "G-Irudia")
                         End Select
                     End If
                 End If
@@ -157,21 +157,21 @@ Module ToolbarAndRibbonManager
     End Class
 
     Private Function GetRibbonButton(command As String, smallIcon As String, bigIcon As String, title As String, content As String) As RibbonButton
-        Dim SaveButton As New RibbonButton()
-        SaveButton.Id = "rb" & command
-        SaveButton.CommandParameter = command.Trim
-        SaveButton.ShowText = True
-        SaveButton.Text = title
-        SaveButton.Image = getBitmap(smallIcon)
-        SaveButton.LargeImage = getBitmap(bigIcon)
-        SaveButton.ShowImage = True
-        SaveButton.Size = RibbonItemSize.Large
-        SaveButton.ShowToolTipOnDisabled = True
-        SaveButton.CommandHandler = New MyCmdHandler
-        SaveButton.Name = title
-        SaveButton.Description = content
-        SaveButton.Orientation = System.Windows.Controls.Orientation.Vertical
-        Return SaveButton
+        Dim button As New RibbonButton()
+        button.Id = "rb" & command
+        button.CommandParameter = command.Trim
+        button.ShowText = True
+        button.Text = title
+        button.Image = getBitmap(smallIcon)
+        button.LargeImage = getBitmap(bigIcon)
+        button.ShowImage = True
+        button.Size = RibbonItemSize.Large
+        button.ShowToolTipOnDisabled = True
+        button.CommandHandler = New MyCmdHandler
+        button.Name = title
+        button.Description = content
+        button.Orientation = System.Windows.Controls.Orientation.Vertical
+        Return button
     End Function
 
     Private Sub LoadRibbon(activateRibbon As Boolean)
@@ -282,8 +282,7 @@ Module ToolbarAndRibbonManager
                 ' The Tag is later used both to activate this identification and to find the
                 ' button again.
                 toggleButton.Tag = IdtInfo
-                Dim PBtn As RibbonToggleButton = toggleButton
-                Row.Items.Add(PBtn)
+                Row.Items.Add(toggleButton)
                 Row.Items.Add(New RibbonRowBreak)
             Next
         End If
@@ -308,15 +307,15 @@ Module ToolbarAndRibbonManager
         ' While the flag is set, any Execute call returns without acting, so unchecking every
         ' toggle here cannot send ActivateInfo(Nothing) back to the control that just started an
         ' identification.
-        aplyingChanges = True
+        applyingChanges = True
         IdentificationCancelled()
-        aplyingChanges = False
+        applyingChanges = False
         Dim SourcePanel As RibbonPanelSource = _tab.Panels.ElementAt(1).Source
         For Each Itm As RibbonItem In SourcePanel.Items
             For Each SItm As RibbonItem In CType(Itm, RibbonRowPanel).Items
                 ' Buttons are matched through the IdentifyInfo stored in Tag, so only the button
                 ' whose info equals identInfo ends up checked.
-                If SItm.GetType Is GetType(RibbonToggleButton) AndAlso (CType(SItm.Tag, Object).Equals(identInfo)) Then
+                If SItm.GetType Is GetType(RibbonToggleButton) AndAlso SItm.Tag.Equals(identInfo) Then
                     CType(SItm, RibbonToggleButton).IsChecked = True
                 End If
             Next

@@ -427,8 +427,8 @@ Public Class ctlIdentificationsManager
         chkNewWindow.Enabled = True
         pnlAvailableIdentifications.Enabled = True
         If gettingPoint Then
-            ' Chr(27) is Escape, which ends the pending point prompt in the active document.
-            ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.SendStringToExecute(Chr(27), False, True, False)
+            ' Escape ends the pending point prompt in the active document.
+            ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.SendStringToExecute(vbEsc, False, True, False)
         End If
         CloseAllInfoWindows()
         RaiseEvent IdentificationCancelled()
