@@ -45,25 +45,25 @@ Public Class Asistant
     ''' </summary>
     Private Sub loadInfo(ByVal wmsConnection As OgcConnector.OgcConnection)
         If Not IsNothing(wmsConnection) Then
-            Dim Capas As OgcConnector.OgcCapabilities = wmsConnection.Capabilities
-            Me.lbVersion.Text = Capas.Version
-            Me.tbTitle.Text = Capas.Service.Title
-            Me.tbAbstract.Text = Capas.Service.Abstract
-            ReviewContact(Capas.Service.ContactInformation)
-            Me.lbOrg.Text = Capas.Service.ContactInformation.ContactPersonPrimary.ContactOrganization
-            Me.lbPerson.Text = Capas.Service.ContactInformation.ContactPersonPrimary.ContactPerson
-            Me.lbPosition.Text = Capas.Service.ContactInformation.ContactPosition
-            Me.lbMail.Text = Capas.Service.ContactInformation.ContactElectronicMailAddress
-            Me.lbTel.Text = Capas.Service.ContactInformation.ContactVoiceTelephone
-            Me.lbFax.Text = Capas.Service.ContactInformation.ContactFacsimileTelephone
+            Dim wmsCapabilities As OgcConnector.OgcCapabilities = wmsConnection.Capabilities
+            Me.lbVersion.Text = wmsCapabilities.Version
+            Me.tbTitle.Text = wmsCapabilities.Service.Title
+            Me.tbAbstract.Text = wmsCapabilities.Service.Abstract
+            ReviewContact(wmsCapabilities.Service.ContactInformation)
+            Me.lbOrg.Text = wmsCapabilities.Service.ContactInformation.ContactPersonPrimary.ContactOrganization
+            Me.lbPerson.Text = wmsCapabilities.Service.ContactInformation.ContactPersonPrimary.ContactPerson
+            Me.lbPosition.Text = wmsCapabilities.Service.ContactInformation.ContactPosition
+            Me.lbMail.Text = wmsCapabilities.Service.ContactInformation.ContactElectronicMailAddress
+            Me.lbTel.Text = wmsCapabilities.Service.ContactInformation.ContactVoiceTelephone
+            Me.lbFax.Text = wmsCapabilities.Service.ContactInformation.ContactFacsimileTelephone
             ' In VB, a Nothing string compares equal to "", so a missing address also clears the
             ' label.
-            If Capas.Service.ContactInformation.ContactAddress.Address <> "" Then
-                Me.lbDireccion.Text = Capas.Service.ContactInformation.ContactAddress.Address _
-                    & " " & Capas.Service.ContactInformation.ContactAddress.PostCode & vbCrLf _
-                    & Capas.Service.ContactInformation.ContactAddress.City _
-                    & "(" & Capas.Service.ContactInformation.ContactAddress.StateOrProvince & ")" & vbCrLf _
-                    & Capas.Service.ContactInformation.ContactAddress.Country
+            If wmsCapabilities.Service.ContactInformation.ContactAddress.Address <> "" Then
+                Me.lbDireccion.Text = wmsCapabilities.Service.ContactInformation.ContactAddress.Address _
+                    & " " & wmsCapabilities.Service.ContactInformation.ContactAddress.PostCode & vbCrLf _
+                    & wmsCapabilities.Service.ContactInformation.ContactAddress.City _
+                    & "(" & wmsCapabilities.Service.ContactInformation.ContactAddress.StateOrProvince & ")" & vbCrLf _
+                    & wmsCapabilities.Service.ContactInformation.ContactAddress.Country
             Else
                 Me.lbDireccion.Text = ""
             End If
@@ -176,40 +176,40 @@ Public Class Asistant
             ' uses the same five fields as the other leaves. A top layer without a style gets
             ' "default", as the other leaves do.
             If IsNothing(Me.CurConn.Capabilities.Capability.Layer.Style) Then Me.CurConn.Capabilities.Capability.Layer.Style = New OgcConnector.Capabilities.Style With {.Name = "default"}
-            Dim n As TreeNode = Me.tvLayersTree.Nodes.Add(Me.CurConn.Capabilities.Capability.Layer.Name & "|" & Me.CurConn.Capabilities.Capability.Layer.Style.Name & "|all|all", "Todas las capas", 2)
+            Dim rootNode As TreeNode = Me.tvLayersTree.Nodes.Add(Me.CurConn.Capabilities.Capability.Layer.Name & "|" & Me.CurConn.Capabilities.Capability.Layer.Style.Name & "|all|all", "Todas las capas", 2)
             ' A missing legend is filled in with an empty URL so the tag concatenation below can
             ' read OnlineResource.
             If IsNothing(Me.CurConn.Capabilities.Capability.Layer.Style.LegendUrl) Then
                 Me.CurConn.Capabilities.Capability.Layer.Style.LegendUrl = New OgcConnector.Capabilities.LegendUrl
                 Me.CurConn.Capabilities.Capability.Layer.Style.LegendUrl.OnlineResource = ""
             End If
-            n.Tag = Me.CurConn.Capabilities.Capability.Layer.Name & "|" & Me.CurConn.Capabilities.Capability.Layer.Style.Name & "|" & Me.CurConn.Capabilities.Capability.Layer.Title & "|" & Me.CurConn.Capabilities.Capability.Layer.Style.LegendUrl.OnlineResource & "|" & Me.CurConn.Capabilities.Capability.Layer.Queryable
-            n.StateImageIndex = 2
-            n.SelectedImageIndex = 2
+            rootNode.Tag = Me.CurConn.Capabilities.Capability.Layer.Name & "|" & Me.CurConn.Capabilities.Capability.Layer.Style.Name & "|" & Me.CurConn.Capabilities.Capability.Layer.Title & "|" & Me.CurConn.Capabilities.Capability.Layer.Style.LegendUrl.OnlineResource & "|" & Me.CurConn.Capabilities.Capability.Layer.Queryable
+            rootNode.StateImageIndex = 2
+            rootNode.SelectedImageIndex = 2
 
         Else
             ' In this branch the root always has children, so GetSelectedNodes never reads it.
             ' Only its key is set.
-            Dim n As TreeNode = Me.tvLayersTree.Nodes.Add("all|all|all|all|false", "Todas las capas")
-            n.StateImageIndex = 0
-            n.SelectedImageIndex = 0
+            Dim rootNode As TreeNode = Me.tvLayersTree.Nodes.Add("all|all|all|all|false", "Todas las capas")
+            rootNode.StateImageIndex = 0
+            rootNode.SelectedImageIndex = 0
             For Each MainLayer As OgcConnector.Capabilities.Layer In Me.CurConn.Capabilities.Capability.Layer.Layers
                 If MainLayer.Layers.Count = 0 Then
                     If IsNothing(MainLayer.Style) Then
                         ' A layer without a style gets "default" as both its style and its legend.
-                        n.Nodes.Add(MainLayer.Name & "|default", MainLayer.Title, 2).Tag = MainLayer.Name & "|default|" & MainLayer.Title & "|default|" & MainLayer.Queryable
+                        rootNode.Nodes.Add(MainLayer.Name & "|default", MainLayer.Title, 2).Tag = MainLayer.Name & "|default|" & MainLayer.Title & "|default|" & MainLayer.Queryable
                     Else
-                        Dim TN As TreeNode = n.Nodes.Add(MainLayer.Name & "|" & MainLayer.Style.Name, MainLayer.Title, 2)
+                        Dim node As TreeNode = rootNode.Nodes.Add(MainLayer.Name & "|" & MainLayer.Style.Name, MainLayer.Title, 2)
                         If IsNothing(MainLayer.Style.LegendUrl) Then MainLayer.Style.LegendUrl = New LegendUrl
-                        TN.Tag = MainLayer.Name & "|" & MainLayer.Style.Name & "|" & MainLayer.Title & "|" & MainLayer.Style.LegendUrl.OnlineResource & "|" & MainLayer.Queryable
+                        node.Tag = MainLayer.Name & "|" & MainLayer.Style.Name & "|" & MainLayer.Title & "|" & MainLayer.Style.LegendUrl.OnlineResource & "|" & MainLayer.Queryable
                     End If
                 Else
                     ' Group nodes start with the closed-folder image (0) and show the open-folder
                     ' image (1) when selected.
-                    Dim TN As TreeNode = n.Nodes.Add(MainLayer.Name & "|default", MainLayer.Title, 0)
-                    TN.Tag = MainLayer.Name & "|default|" & MainLayer.Title & "|default|false"
-                    TN.SelectedImageIndex = 1
-                    LoadSubNodes(TN, MainLayer)
+                    Dim node As TreeNode = rootNode.Nodes.Add(MainLayer.Name & "|default", MainLayer.Title, 0)
+                    node.Tag = MainLayer.Name & "|default|" & MainLayer.Title & "|default|false"
+                    node.SelectedImageIndex = 1
+                    LoadSubNodes(node, MainLayer)
                 End If
             Next
         End If
@@ -220,15 +220,15 @@ Public Class Asistant
                 If IsNothing(Layer.Style) Then
                     MainNode.Nodes.Add(Layer.Name & "|default", Layer.Title, 2).Tag = Layer.Name & "|default|" & Layer.Title & "|default|" & Layer.Queryable
                 Else
-                    Dim TN As TreeNode = MainNode.Nodes.Add(Layer.Name & "|" & Layer.Style.Name, Layer.Title, 2)
+                    Dim node As TreeNode = MainNode.Nodes.Add(Layer.Name & "|" & Layer.Style.Name, Layer.Title, 2)
                     If IsNothing(Layer.Style.LegendUrl) Then Layer.Style.LegendUrl = New LegendUrl
-                    TN.Tag = Layer.Name & "|" & Layer.Style.Name & "|" & Layer.Title & "|" & Layer.Style.LegendUrl.OnlineResource & "|" & Layer.Queryable
+                    node.Tag = Layer.Name & "|" & Layer.Style.Name & "|" & Layer.Title & "|" & Layer.Style.LegendUrl.OnlineResource & "|" & Layer.Queryable
                 End If
             Else
-                Dim TN As TreeNode = MainNode.Nodes.Add(Layer.Name & "|default", Layer.Title, 0)
-                TN.Tag = Layer.Name & "|default|" & Layer.Title & "|default|false"
+                Dim node As TreeNode = MainNode.Nodes.Add(Layer.Name & "|default", Layer.Title, 0)
+                node.Tag = Layer.Name & "|default|" & Layer.Title & "|default|false"
 
-                LoadSubNodes(TN, Layer)
+                LoadSubNodes(node, Layer)
             End If
         Next
     End Sub
@@ -354,11 +354,11 @@ Public Class Asistant
         ' If the new map cannot be found, nothing is saved and the dialog stays open.
         If Not IsNothing(WMSMap) Then
             For Each sLayer As String In selectedLayers
-                ' Leaf tags are "Name|Style|Title|Legend|Queryable", so Spl(0) is the name, Spl(2)
-                ' the title, Spl(1) the style, Spl(3) the legend URL and Spl(4) the queryable
+                ' Leaf tags are "Name|Style|Title|Legend|Queryable", so tagFields(0) is the name, tagFields(2)
+                ' the title, tagFields(1) the style, tagFields(3) the legend URL and tagFields(4) the queryable
                 ' flag.
-                Dim Spl() As String = sLayer.Split("|"c)
-                WMSMap.Layers.Add(Spl(0), Spl(2), Spl(1), Spl(3), CBool(Spl(4)))
+                Dim tagFields() As String = sLayer.Split("|"c)
+                WMSMap.Layers.Add(tagFields(0), tagFields(2), tagFields(1), tagFields(3), CBool(tagFields(4)))
             Next
             WMSService.Maps.Save()
             Config.LoadServices()

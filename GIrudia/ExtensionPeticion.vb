@@ -12,7 +12,7 @@ Public Class ExtensionPeticion
     Private out_Escala As Double
     Private out_largura As Double
     Private out_altura As Double
-    Private out_viusize As Double
+    Private out_viewsize As Double
 
     Public ReadOnly Property Box() As BoundingBox
         Get
@@ -40,14 +40,14 @@ Public Class ExtensionPeticion
 
     Public ReadOnly Property ViewSize As Double
         Get
-            Return out_viusize
+            Return out_viewsize
         End Get
     End Property
 
     'Funcio que aconsegueix informacio necessaria de la vista actual del document obert
     Private Sub GetActualViewExtent(ByRef XMin As Double, ByRef YMin As Double, ByRef XMax As Double, ByRef YMax As Double, ByRef largura As Integer, ByRef altura As Integer, ByRef viewsize As Double)
         Dim viewctr As ZwSoft.ZwCAD.Geometry.Point3d 'Centre actual de la vista
-        Dim ss As ZwSoft.ZwCAD.Geometry.Point2d = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") 'Obtenir quantGeoid es pixels de trama
+        Dim screenSize As ZwSoft.ZwCAD.Geometry.Point2d = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") ' Screen size in pixels
 
         ' In a layout, the extent comes from the current viewport's centre and height; in model
         ' space it comes from VIEWCTR and VIEWSIZE.
@@ -59,25 +59,25 @@ Public Class ExtensionPeticion
                 Dim vpid As ZwSoft.ZwCAD.DatabaseServices.ObjectId = ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database.PaperSpaceVportId
                 Dim vp As ZwSoft.ZwCAD.DatabaseServices.Viewport = TryCast(tr.GetObject(ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.CurrentViewportObjectId, ZwSoft.ZwCAD.DatabaseServices.OpenMode.ForRead), ZwSoft.ZwCAD.DatabaseServices.Viewport)
                 viewctr = New ZwSoft.ZwCAD.Geometry.Point3d(vp.ViewCenter.X, vp.ViewCenter.Y, 0)
-                ss = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE")
+                screenSize = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE")
                 viewsize = vp.ViewHeight
             End Using
         Else
             viewsize = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("VIEWSIZE") 'Alçada de la finestra en metres
             viewctr = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("VIEWCTR") 'Centre actual de la vista
-            ss = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") 'Obtenir quantGeoid es pixels de trama
+            screenSize = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") ' Screen size in pixels
 
         End If
 
         'Calcular la amplada de la finestra en metres
         YMin = viewctr(1) - viewsize / 2
         YMax = viewctr(1) + viewsize / 2
-        Dim w = viewsize * ss.X / ss.Y
+        Dim w = viewsize * screenSize.X / screenSize.Y
         XMin = viewctr(0) - w / 2
         XMax = viewctr(0) + w / 2
 
-        largura = ss.X
-        altura = ss.Y
+        largura = screenSize.X
+        altura = screenSize.Y
         ' The viewsize returned is the view width, not its height, so ViewSize is a width.
         ' Example: height 100 on 1600 x 800 gives 200.
         viewsize = w
@@ -95,7 +95,7 @@ Public Class ExtensionPeticion
 
         Try
 
-            GetActualViewExtent(XMin, YMin, XMax, YMax, out_largura, out_altura, out_viusize)
+            GetActualViewExtent(XMin, YMin, XMax, YMax, out_largura, out_altura, out_viewsize)
 
             Dim Igual As Boolean = False
             Dim Modificat As Boolean = False
@@ -150,7 +150,7 @@ Public Class ExtensionPeticion
             ' Keeps the ground size of a pixel after clipping. Example: width 200 over 1600 px is
             ' 0.125 per pixel, so a clipped width of 100 needs 800 px.
             If Modificat Then
-                Dim p As Double = out_viusize / out_largura
+                Dim p As Double = out_viewsize / out_largura
                 out_largura = (XMax - XMin) / p
                 out_altura = (YMax - YMin) / p
 

@@ -231,15 +231,15 @@ Public Class GMain
 
     End Sub
     Private Sub mnuAdd_Click(sender As System.Object, e As System.EventArgs) Handles mnuAdd.Click
-        Dim W As New Asistant()
-        W.OwnerTab = Me
-        ZwApplication.ShowModelessDialog(W)
+        Dim wizard As New Asistant()
+        wizard.OwnerTab = Me
+        ZwApplication.ShowModelessDialog(wizard)
     End Sub
 
     Private Sub mnuAddWMTS_Click(sender As System.Object, e As System.EventArgs) Handles mnuAddWMTS.Click
-        Dim W As New WMTSAsistant()
-        W.OwnerTab = Me
-        ZwApplication.ShowModelessDialog(W)
+        Dim wizard As New WMTSAsistant()
+        wizard.OwnerTab = Me
+        ZwApplication.ShowModelessDialog(wizard)
     End Sub
 
     Private Sub mnuEdit_Click(sender As System.Object, e As System.EventArgs) Handles mnuEdit.Click
@@ -408,21 +408,20 @@ Public Class GMain
 
     Sub loadMapCombo()
 
-        Dim MP As System.Data.DataRow
         cbMapas.Items.Clear()
 
-        For Each MP In Config.Services.getAllMapsAsDataSet.Tables(0).Rows
+        For Each mapRow As System.Data.DataRow In Config.Services.getAllMapsAsDataSet.Tables(0).Rows
             ' The name is padded with 250 spaces so the "|mapId@serviceId" suffix falls outside
             ' the visible width. Split("|")(1) later reads the id, so the text before it must
             ' contain no "|".
-            cbMapas.Items.Add(MP("name") & Space(250) & "|" & MP("id"))
-            If MP("id") = Config.ActMapID & "@" & Config.ActServiceID Then
+            cbMapas.Items.Add(mapRow("name") & Space(250) & "|" & mapRow("id"))
+            If mapRow("id") = Config.ActMapID & "@" & Config.ActServiceID Then
 
                 ' The combo is Sorted, so the new item's index is not Count - 1; the list is
                 ' scanned by id instead.
                 For i = 0 To cbMapas.Items.Count - 1
 
-                    If cbMapas.Items(i).ToString.Split("|")(1) = MP("id") Then
+                    If cbMapas.Items(i).ToString.Split("|")(1) = mapRow("id") Then
                         cbMapas.SelectedIndex = i
                     End If
 
@@ -436,9 +435,8 @@ Public Class GMain
 
     Private Sub cbMapas_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cbMapas.SelectedIndexChanged
 
-        Dim ID(1) As String
         ' ID(0) is the map id and ID(1) the service id, from the "mapId@serviceId" suffix.
-        ID = cbMapas.SelectedItem.ToString.Split("|")(1).Split("@")
+        Dim ID() As String = cbMapas.SelectedItem.ToString.Split("|")(1).Split("@")
 
         ' Saves only when the selection actually changes the active map or service.
         If Config.ActMapID <> ID(0) Or Config.ActServiceID <> ID(1) Then
@@ -472,7 +470,7 @@ Public Class GMain
 
     End Sub
 
-    Overloads Sub GetBG_FullExtent()
+    Sub GetBG_FullExtent()
 
         Dim Box As OGCConnections.BoundingBox = Config.getServiceBox
         ' Zooms to the service bounding box, then requests the background for that new view.
@@ -480,13 +478,13 @@ Public Class GMain
         GetBG_ActualExtent()
     End Sub
 
-    Overloads Sub GetBG_ActualExtent()
+    Sub GetBG_ActualExtent()
 
         DocHandlers.getActiveDocMapGetter(lbUpdatingBG, context).GetBG(False)
 
     End Sub
 
-    Overloads Sub ClearBG()
+    Sub ClearBG()
         DocHandlers.RemoveMapGetter()
         lbUpdatingBG.Visible = False
         AppActivate(ZwApplication.MainWindow.Text)

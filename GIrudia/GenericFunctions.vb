@@ -40,7 +40,7 @@ Module GenericFunctions
         End Try
     End Function
     Friend Function getMyPath() As String
-        Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(System.Type.GetType("G_Irudia.GenericFunctions")).Location)
+        Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetAssembly(GetType(GenericFunctions)).Location)
     End Function
 
     Public Function GetFileContents(ByVal FullPath As String) As String
@@ -58,12 +58,12 @@ Module GenericFunctions
     End Function
     Public Function SaveTextToFile(ByVal strData As String, ByVal FullPath As String) As Boolean
         Dim bAns As Boolean = False
-        Dim objReader As System.IO.StreamWriter
+        Dim objWriter As System.IO.StreamWriter
         Try
             ' An existing file is overwritten, not appended to.
-            objReader = New System.IO.StreamWriter(FullPath)
-            objReader.Write(strData)
-            objReader.Close()
+            objWriter = New System.IO.StreamWriter(FullPath)
+            objWriter.Write(strData)
+            objWriter.Close()
             bAns = True
         Catch Ex As Exception
         End Try

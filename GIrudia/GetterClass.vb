@@ -12,8 +12,8 @@ Public Class GetterClass
     ''' This counts total attempts: one download plus at most two retries before the error is
     ''' reported.
     ''' </summary>
-    Const MaxRetris As Byte = 3
-    Dim Retri As Byte = 0
+    Const MaxRetries As Byte = 3
+    Dim Retries As Byte = 0
 
     Public Sub New(contextThread As Threading.SynchronizationContext)
         context = contextThread
@@ -27,8 +27,8 @@ Public Class GetterClass
 
         client.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
         AddHandler client.DownloadFileCompleted, AddressOf DownloadFileCompleted
-        Dim users As New UserState With {.getter = Me, .proxy = proxy}
-        client.DownloadFileAsync(New Uri(URL), SaveFile, users)
+        Dim userState As New UserState With {.getter = Me, .proxy = proxy}
+        client.DownloadFileAsync(New Uri(URL), SaveFile, userState)
     End Sub
 
     Private Class UserState
@@ -61,32 +61,32 @@ Public Class GetterClass
                 End If
             End Try
             If bError Then
-                Retri += 1
-                If Retri < MaxRetris Then
+                Retries += 1
+                If Retries < MaxRetries Then
                     If IO.File.Exists(SaveFile) Then IO.File.Delete(SaveFile)
                     DownloadPage(DirectCast(e.UserState, UserState).proxy)
                 Else
                     If String.IsNullOrEmpty(BackURL) = False Then URL = BackURL
                     ' The counter is reset so the instance can be reused. e.Error is Nothing on
                     ' this path, so the reported code is -99.
-                    Retri = 0
+                    Retries = 0
                     context.Send(AddressOf Me.ProcExitERROR, e.Error)
                 End If
             Else
                 If String.IsNullOrEmpty(BackURL) = False Then URL = BackURL
-                Retri = 0
+                Retries = 0
                 ' Send blocks the completion thread until the handler has run on the caller's
                 ' thread.
                 context.Send(AddressOf Me.ProcExitOK, DirectCast(e.UserState, UserState).getter)
             End If
         Else
-            Retri += 1
-            If Retri < MaxRetris Then
+            Retries += 1
+            If Retries < MaxRetries Then
                 If IO.File.Exists(SaveFile) Then IO.File.Delete(SaveFile)
                 DownloadPage(DirectCast(e.UserState, UserState).proxy)
             Else
                 If String.IsNullOrEmpty(BackURL) = False Then URL = BackURL
-                Retri = 0
+                Retries = 0
                 context.Send(AddressOf Me.ProcExitERROR, e.Error)
             End If
         End If

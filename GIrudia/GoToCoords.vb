@@ -32,9 +32,9 @@ Public Class GoToCoords
             For i As Integer = 0 To cbSRS.Items.Count - 1
                 ' A code may list alternatives separated by "~". Exit For leaves only the inner
                 ' loop, so a later matching row overrides an earlier one.
-                Dim srsx() As String = SRSs(i, 0).Split("~"c)
-                For j As Integer = 0 To srsx.GetUpperBound(0)
-                    If ConfigLoader.Config.ActMap.SRS.EndsWith(srsx(j)) Then
+                Dim srsCodes() As String = SRSs(i, 0).Split("~"c)
+                For j As Integer = 0 To srsCodes.GetUpperBound(0)
+                    If ConfigLoader.Config.ActMap.SRS.EndsWith(srsCodes(j)) Then
                         cbSRS.SelectedIndex = i
                         Exit For
                     End If
@@ -52,16 +52,16 @@ Public Class GoToCoords
         '0-9, '.' '-' can be used in the coordinates
         If "0123456789".Contains(CStr(KeyChar)) Or KeyChar = Chr(Keys.Back) Then
             limitTextInput = KeyChar
-        ElseIf CStr(KeyChar) = "-" Then
+        ElseIf KeyChar = "-"c Then
             ' A minus is accepted only at the start and only once.
             If CType(Source, TextBox).SelectionStart = 0 And Not Source.text.ToString.Contains("-") Then
                 limitTextInput = KeyChar
             Else
                 limitTextInput = Chr(0)
             End If
-        ElseIf CStr(KeyChar) = "." Or CStr(KeyChar) = "," Then
+        ElseIf KeyChar = "."c Or KeyChar = ","c Then
             If Not Source.text.ToString.Contains(".") Then
-                limitTextInput = ".".ToCharArray()(0)
+                limitTextInput = "."c
             Else
                 limitTextInput = Chr(0)
             End If

@@ -42,11 +42,11 @@ Public Class LIDARControl
             'Select SRS
             Me.cbSRS.SelectedIndex = 0
             For i As Integer = 0 To Me.cbSRS.Items.Count - 1
-                Dim currenteSRS As String() = Me.SRSs(i, 0).Split("~"c)
-                For j As Integer = 0 To currenteSRS.GetUpperBound(0)
+                Dim srsCodes As String() = Me.SRSs(i, 0).Split("~"c)
+                For j As Integer = 0 To srsCodes.GetUpperBound(0)
                     ' Exit For leaves only the inner loop, so a later row that also matches
                     ' overrides an earlier one.
-                    If ConfigLoader.Config.ActMap.SRS.EndsWith(currenteSRS(j)) Then
+                    If ConfigLoader.Config.ActMap.SRS.EndsWith(srsCodes(j)) Then
                         Me.cbSRS.SelectedIndex = i
                         Exit For
                     End If
@@ -199,16 +199,16 @@ Public Class LIDARControl
     End Sub
 
     Private Function getCota() As Boolean
-        GetCota = True
+        getCota = True
         If String.IsNullOrEmpty(Me.tbX.Text) Or String.IsNullOrEmpty(Me.tbY.Text) Then
             MsgBox(ConfigLoader.Config.Lang.getText4Key("LIDAR.ERROR.EmptyNumbers"), MsgBoxStyle.Exclamation, ConfigLoader.Config.AppName)
-            GetCota = False
+            getCota = False
         Else
             ' A NegativeInfinity result from PunComa is taken as text that could not be read as a
             ' number.
             If PunComa(Me.tbX.Text) = Double.NegativeInfinity Or PunComa(Me.tbY.Text) = Double.NegativeInfinity Then
                 MsgBox(ConfigLoader.Config.Lang.getText4Key("LIDAR.ERROR.NoNumbers"), MsgBoxStyle.Exclamation, ConfigLoader.Config.AppName)
-                GetCota = False
+                getCota = False
             Else
                 Try
                     'Get height
@@ -235,11 +235,11 @@ Public Class LIDARControl
                         MarcoLIDAR.DrawGuideLines(Fix(PunComa(Me.tbX.Text)), Fix(PunComa(Me.tbY.Text)), Fix(PunComa(Me.tbX.Text)) + 1, Fix(PunComa(Me.tbY.Text)) + 1)
                     End If
                     'Return value
-                    GetCota = True
+                    getCota = True
                 Catch ex As LidarException
                     Me.tbCota.Text = ""
                     MessageBox.Show(ex.Message, ConfigLoader.Config.AppName, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    GetCota = False
+                    getCota = False
                 End Try
             End If
         End If

@@ -149,32 +149,32 @@ Public Class MapEditor
     ''' loadLayersTree, because the save step splits tags by position.
     ''' </summary>
     Private Sub LoadSubNodes(ByVal MainNode As TreeNode, ByVal MainLayer As OgcConnector.Capabilities.Layer)
-        For Each l As OgcConnector.Capabilities.Layer In MainLayer.Layers
+        For Each Layer As OgcConnector.Capabilities.Layer In MainLayer.Layers
             'Is the node a final node?
-            If l.Layers.Count = 0 Then
-                Dim n As TreeNode
-                If IsNothing(l.Style) Then
-                    n = MainNode.Nodes.Add(l.Name & "|" & "default", _
-                                              l.Title, 2)
-                    n.Tag = l.Name & "|" & "default|" & l.Title & "|default|" & l.Queryable
+            If Layer.Layers.Count = 0 Then
+                Dim node As TreeNode
+                If IsNothing(Layer.Style) Then
+                    node = MainNode.Nodes.Add(Layer.Name & "|" & "default", _
+                                              Layer.Title, 2)
+                    node.Tag = Layer.Name & "|" & "default|" & Layer.Title & "|default|" & Layer.Queryable
                 Else
-                    n = MainNode.Nodes.Add(l.Name & "|" & l.Style.Name, _
-                                              l.Title, 2)
-                    If IsNothing(l.Style.LegendUrl) Then
-                        l.Style.LegendUrl = New OgcConnector.Capabilities.LegendUrl
+                    node = MainNode.Nodes.Add(Layer.Name & "|" & Layer.Style.Name, _
+                                              Layer.Title, 2)
+                    If IsNothing(Layer.Style.LegendUrl) Then
+                        Layer.Style.LegendUrl = New OgcConnector.Capabilities.LegendUrl
                     End If
-                    n.Tag = l.Name & "|" & l.Style.Name & _
-                    "|" & l.Title & "|" & l.Style.LegendUrl.OnlineResource & "|" & l.Queryable
+                    node.Tag = Layer.Name & "|" & Layer.Style.Name & _
+                    "|" & Layer.Title & "|" & Layer.Style.LegendUrl.OnlineResource & "|" & Layer.Queryable
                 End If
 
 
-                n.Checked = LayerList.Contains(l.Name)
+                node.Checked = LayerList.Contains(Layer.Name)
             Else
-                Dim n As TreeNode = MainNode.Nodes.Add(l.Name & "|" & "default", _
-                                                                  l.Title, 0)
-                n.Tag = l.Name & "|" & "default|" & l.Title & "|default|false"
-                n.Checked = LayerList.Contains(l.Name)
-                LoadSubNodes(n, l)
+                Dim node As TreeNode = MainNode.Nodes.Add(Layer.Name & "|" & "default", _
+                                                                  Layer.Title, 0)
+                node.Tag = Layer.Name & "|" & "default|" & Layer.Title & "|default|false"
+                node.Checked = LayerList.Contains(Layer.Name)
+                LoadSubNodes(node, Layer)
             End If
         Next
     End Sub
@@ -282,12 +282,12 @@ Public Class MapEditor
     End Sub
 
     Private Sub btNext2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btNext2.Click
-        Dim Layers As New List(Of String)
-        GetSelectedNodes(tvLayersTree.Nodes, Layers)
+        Dim selectedLayers As New List(Of String)
+        GetSelectedNodes(tvLayersTree.Nodes, selectedLayers)
 
         ' Save is refused when no leaf layer is checked, the name is empty, or no format or SRS
         ' is selected.
-        If Layers.Count = 0 Or tbMapName.Text = "" OrElse IsNothing(cbImageFormat.SelectedItem) OrElse IsNothing(cbSRS.SelectedItem) Then
+        If selectedLayers.Count = 0 Or tbMapName.Text = "" OrElse IsNothing(cbImageFormat.SelectedItem) OrElse IsNothing(cbSRS.SelectedItem) Then
             MsgBox(ConfigLoader.Config.Lang.getText4Key("Asistant.ERROR.NoMapInfo"), MsgBoxStyle.Information, ConfigLoader.Config.AppName)
             Exit Sub
         End If
@@ -314,9 +314,9 @@ Public Class MapEditor
 
             'Selected layers
             CurMap.Layers = New OGCMaps.Layers(ActService)
-            For Each layer As String In Layers
-                Dim l() As String = layer.Split("|")
-                CurMap.Layers.Add(l(0), l(2), l(1), l(3), l(4))
+            For Each layerTag As String In selectedLayers
+                Dim tagFields() As String = layerTag.Split("|")
+                CurMap.Layers.Add(tagFields(0), tagFields(2), tagFields(1), tagFields(3), tagFields(4))
             Next
 
             ' After saving, the services are reloaded from configuration so that other views read

@@ -20,14 +20,14 @@ Public Class ProxySettings
 
         Me.lstServices.Items.Clear()
         'Cargar las URLs
-        Dim ServersList As String = ",,,"
+        Dim ServerList As String = ",,,"
         For i As Integer = 1 To ConfigLoader.Config.Services.Count()
             If ConfigLoader.Config.Services.Item(i).URL.Split("/"c).Length > 2 Then
-                Dim TmpSrv As String = ConfigLoader.Config.Services.Item(i).URL.Split("/"c)(2)
-                If (ServersList & ",,,").IndexOf("," & TmpSrv & ",") < 0 Then
+                Dim Host As String = ConfigLoader.Config.Services.Item(i).URL.Split("/"c)(2)
+                If (ServerList & ",,,").IndexOf("," & Host & ",") < 0 Then
                     ' The check state comes from the first service found with this host.
                     Me.lstServices.Items.Add(ConfigLoader.Config.Services.Item(i).URL.Split("/"c)(2), ConfigLoader.Config.Services.Item(i).UseProxy)
-                    ServersList = ServersList & "," & TmpSrv
+                    ServerList = ServerList & "," & Host
                 End If
             End If
         Next

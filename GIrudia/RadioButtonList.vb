@@ -9,7 +9,7 @@ Public Class RadioButtonList
     ''' <summary>
     ''' Caches the size of the radio buttons that are rendered.
     ''' </summary>
-    Private s As Size
+    Private glyphSize As Size
 
     ''' <summary>
     ''' Handles the creation of the control.
@@ -22,7 +22,7 @@ Public Class RadioButtonList
         Using g As Graphics = Graphics.FromHwnd(IntPtr.Zero)
             ' Measured once against the screen and cached, then used to centre the glyph in each
             ' row.
-            Me.s = RadioButtonRenderer.GetGlyphSize(g, VisualStyles.RadioButtonState.CheckedNormal)
+            Me.glyphSize = RadioButtonRenderer.GetGlyphSize(g, VisualStyles.RadioButtonState.CheckedNormal)
         End Using
     End Sub
 
@@ -34,7 +34,7 @@ Public Class RadioButtonList
     ''' </param>
     Protected Overrides Sub OnDrawItem(ByVal e As DrawItemEventArgs)
         ' With no items, the control's Name is drawn instead of an item text.
-        Dim s As String = If((MyBase.Items.Count > 0), Me.GetItemText(MyBase.Items(e.Index)), MyBase.Name)
+        Dim itemText As String = If((MyBase.Items.Count > 0), Me.GetItemText(MyBase.Items(e.Index)), MyBase.Name)
         Dim bounds As Rectangle = e.Bounds
         Dim location As Point
         Dim flags As TextFormatFlags = TextFormatFlags.NoPrefix
@@ -46,11 +46,11 @@ Public Class RadioButtonList
             ' The glyph is centred in a square of row height at the right edge, and the text area
             ' loses that square. With ItemHeight 15 and a glyph 13 wide, the offset is (15-13)/2 =
             ' 1. A .5 result is rounded when converted to Integer.
-            location = New Point((bounds.Right - bounds.Height) + ((Me.ItemHeight - Me.s.Width) / 2), bounds.Top + ((Me.ItemHeight - Me.s.Height) / 2))
+            location = New Point((bounds.Right - bounds.Height) + ((Me.ItemHeight - Me.glyphSize.Width) / 2), bounds.Top + ((Me.ItemHeight - Me.glyphSize.Height) / 2))
             bounds = New Rectangle(bounds.Left, bounds.Top, bounds.Width - bounds.Height, bounds.Height)
             flags = flags Or TextFormatFlags.Right Or TextFormatFlags.RightToLeft
         Else
-            location = New Point(bounds.Left + ((Me.ItemHeight - Me.s.Width) / 2), bounds.Top + ((Me.ItemHeight - Me.s.Height) / 2))
+            location = New Point(bounds.Left + ((Me.ItemHeight - Me.glyphSize.Width) / 2), bounds.Top + ((Me.ItemHeight - Me.glyphSize.Height) / 2))
             ' Left-to-right layout: the glyph square is at the left and the text starts one row
             ' height in.
             bounds = New Rectangle(bounds.Left + bounds.Height, bounds.Top, bounds.Width - bounds.Height, bounds.Height)
@@ -63,7 +63,7 @@ Public Class RadioButtonList
             e.Graphics.FillRectangle(brush, e.Bounds)
         End Using
         RadioButtonRenderer.DrawRadioButton(e.Graphics, location, state)
-        TextRenderer.DrawText(e.Graphics, s, MyBase.Font, bounds, colors, back, flags)
+        TextRenderer.DrawText(e.Graphics, itemText, MyBase.Font, bounds, colors, back, flags)
         e.DrawFocusRectangle()
 
         ' The DrawItem event is raised after the custom drawing, so handlers draw on top of it.

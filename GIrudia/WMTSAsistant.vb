@@ -12,15 +12,15 @@ Public Class WMTSAsistant
     Private CurConn As OGCConnections.WMTSServiceInfo = Nothing
 
 #Region "Events"
-    Private Sub Asistant_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub WMTSAsistant_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Integer.MaxValue marks that no WMTS service was found.
-        Dim FirstWMTSdId As Integer = Integer.MaxValue
+        Dim FirstWMTSId As Integer = Integer.MaxValue
 
         ' Services is indexed from 1.
         For j As Integer = 1 To Config.Services.Count
             If Config.Services.Item(j).Type = OGCMaps.MapType.WMTS Then
-                If Config.Services.Item(j).id < FirstWMTSdId Then
-                    FirstWMTSdId = Config.Services.Item(j).id
+                If Config.Services.Item(j).id < FirstWMTSId Then
+                    FirstWMTSId = Config.Services.Item(j).id
                 End If
                 cbWMTS.Items.Add(Config.Services.Item(j).URL)
                 If Config.Services.Item(j).id = Config.ActServiceID Then
@@ -30,10 +30,10 @@ Public Class WMTSAsistant
         Next
         If Config.Services.ItemById(Config.ActServiceID).Type = OGCMaps.MapType.WMTS Then
             loadInfo(Config.getConnection(Config.ActServiceID, OGCMaps.MapType.WMTS))
-        ElseIf FirstWMTSdId < Integer.MaxValue Then
+        ElseIf FirstWMTSId < Integer.MaxValue Then
             ' The combo shows the URL of the service whose information is loaded.
-            cbWMTS.Text = Config.Services.ItemById(FirstWMTSdId).URL
-            loadInfo(Config.getConnection(FirstWMTSdId, OGCMaps.MapType.WMTS))
+            cbWMTS.Text = Config.Services.ItemById(FirstWMTSId).URL
+            loadInfo(Config.getConnection(FirstWMTSId, OGCMaps.MapType.WMTS))
         End If
 
         Me.Text = Config.Lang.getText4Key("Asistant")
@@ -78,17 +78,17 @@ Public Class WMTSAsistant
     End Sub
 
     Private Sub btnConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConnect.Click
-        Dim objProxy As OgcConnector.ProxySettings = Nothing
+        Dim proxy As OgcConnector.ProxySettings = Nothing
         'Compruebo si hay proxy
         'Si hay
         If Config.UseProxy Then
-            objProxy = New OgcConnector.ProxySettings
-            objProxy.Enable = cbProxy.Checked
-            objProxy.Server = Config.ProxyServer
-            objProxy.Port = Config.ProxyPort
-            objProxy.User = Config.ProxyUser
-            objProxy.Pass = Config.ProxyPwd
-            objProxy.BypassList = ""
+            proxy = New OgcConnector.ProxySettings
+            proxy.Enable = cbProxy.Checked
+            proxy.Server = Config.ProxyServer
+            proxy.Port = Config.ProxyPort
+            proxy.User = Config.ProxyUser
+            proxy.Pass = Config.ProxyPwd
+            proxy.BypassList = ""
         End If
 
         ' Connects only when there is no connection yet or the URL differs, ignoring case, so the
@@ -96,7 +96,7 @@ Public Class WMTSAsistant
         ' lookup throws, CurConn is cleared, so no other service's layers are shown or saved.
         If IsNothing(CurConn) OrElse CurConn.URL.ToLower <> cbWMTS.Text.ToLower Then
             Try
-                CurConn = Config.WMTSConnections.getConnectionByURL(cbWMTS.Text, True, objProxy)
+                CurConn = Config.WMTSConnections.getConnectionByURL(cbWMTS.Text, True, proxy)
             Catch ex As Exception
                 CurConn = Nothing
                 MsgBox(Config.Lang.getText4Key("Asistant.ERROR.ConnectionError"), MsgBoxStyle.Exclamation, Config.AppName)
@@ -147,7 +147,7 @@ Public Class WMTSAsistant
 
     Private Sub loadLayers()
         Dim dtLayers As DataTable = New DataTable()
-        dtLayers.Columns.Add("layer", "".GetType)
+        dtLayers.Columns.Add("layer", GetType(String))
         'Cargo la lista de las capas
         For Each Layer As String In CurConn.GetLayers
             Dim drLayerRow As DataRow = dtLayers.NewRow
@@ -173,7 +173,7 @@ Public Class WMTSAsistant
             End If
 
             Dim dtFormats As DataTable = New DataTable()
-            dtFormats.Columns.Add("format", "".GetType)
+            dtFormats.Columns.Add("format", GetType(String))
             'Cargo los formatos de imagen de la capa
             For Each Format As String In CurConn.GetLayerFormats(CStr(CType(rblLayersList.SelectedValue, DataRowView)("layer")))
                 Dim drFormatRow As DataRow = dtFormats.NewRow
@@ -191,7 +191,7 @@ Public Class WMTSAsistant
 
             Dim dtTileMatrixes As New DataTable
 
-            dtTileMatrixes.Columns.Add("matrix", "".GetType)
+            dtTileMatrixes.Columns.Add("matrix", GetType(String))
             'Cargo las matrices de teselas de la capa
             For Each Matrix As String In CurConn.GetLayerTileMatrixes(CStr(CType(rblLayersList.SelectedValue, DataRowView)("layer")))
                 Dim drMatrixRow As DataRow = dtTileMatrixes.NewRow

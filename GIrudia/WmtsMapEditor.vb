@@ -49,29 +49,29 @@ Public Class WMTSMapEditor
     End Sub
 
     Private Sub loadLayers()
-        Dim SelectedIndex As Integer = -1
+        Dim LayerSelectedIndex As Integer = -1
 
-        Dim dt As New DataTable()
-        dt.Columns.Add("layer", "".GetType)
+        Dim dtLayers As New DataTable()
+        dtLayers.Columns.Add("layer", GetType(String))
 
         For Each layer In CurConn.GetLayers
-            Dim r As DataRow = dt.NewRow
+            Dim r As DataRow = dtLayers.NewRow
             r("layer") = layer
-            dt.Rows.Add(r)
+            dtLayers.Rows.Add(r)
             If layer.Equals(Me.CurMap.LayerName, StringComparison.InvariantCultureIgnoreCase) Then
-                SelectedIndex = dt.Rows.Count - 1
+                LayerSelectedIndex = dtLayers.Rows.Count - 1
             End If
         Next
 
-        rblLayersList.DataSource = dt
+        rblLayersList.DataSource = dtLayers
         rblLayersList.DisplayMember = "layer"
         ' Clears the selection first so that setting the wanted index below counts as a change;
         ' the handler below fills the format and matrix lists from the selected layer.
         rblLayersList.SelectedIndex = -1
 
         ' When the saved layer is not among the service's layers, the first layer is selected.
-        If SelectedIndex > -1 Then
-            rblLayersList.SelectedIndex = SelectedIndex
+        If LayerSelectedIndex > -1 Then
+            rblLayersList.SelectedIndex = LayerSelectedIndex
         ElseIf rblLayersList.Items.Count > 0 Then
             rblLayersList.SelectedIndex = 0
         End If
@@ -90,19 +90,19 @@ Public Class WMTSMapEditor
             'Image FOrmat
             Dim ImageFormatSelectedIndex As Integer = -1
 
-            Dim dt2 As New DataTable()
-            dt2.Columns.Add("format", "".GetType)
+            Dim dtFormats As New DataTable()
+            dtFormats.Columns.Add("format", GetType(String))
 
             For Each layerFormat In CurConn.GetLayerFormats(CType(rblLayersList.SelectedValue, DataRowView)("layer"))
-                Dim r As DataRow = dt2.NewRow
+                Dim r As DataRow = dtFormats.NewRow
                 r("format") = layerFormat
-                dt2.Rows.Add(r)
+                dtFormats.Rows.Add(r)
                 If layerFormat.Equals(Me.CurMap.ImageFormat, StringComparison.InvariantCultureIgnoreCase) Then
-                    ImageFormatSelectedIndex = dt2.Rows.Count - 1
+                    ImageFormatSelectedIndex = dtFormats.Rows.Count - 1
                 End If
             Next
 
-            cbImageFormat.DataSource = dt2
+            cbImageFormat.DataSource = dtFormats
             cbImageFormat.DisplayMember = "format"
             cbImageFormat.SelectedIndex = -1
             If ImageFormatSelectedIndex > -1 Then
@@ -115,20 +115,20 @@ Public Class WMTSMapEditor
             'SRS
             Dim SRSSelectedIndex As Integer = -1
 
-            Dim dt3 As New DataTable()
-            dt3.Columns.Add("matrix", "".GetType)
+            Dim dtTileMatrixes As New DataTable()
+            dtTileMatrixes.Columns.Add("matrix", GetType(String))
 
             ' The chosen tile matrix set is stored in the map's SRS property.
             For Each layerMatrix As String In CurConn.GetLayerTileMatrixes(CType(rblLayersList.SelectedValue, DataRowView)("layer"))
-                Dim r As DataRow = dt3.NewRow
+                Dim r As DataRow = dtTileMatrixes.NewRow
                 r("matrix") = layerMatrix
-                dt3.Rows.Add(r)
+                dtTileMatrixes.Rows.Add(r)
                 If layerMatrix.Equals(Me.CurMap.SRS, StringComparison.InvariantCultureIgnoreCase) Then
-                    SRSSelectedIndex = dt3.Rows.Count - 1
+                    SRSSelectedIndex = dtTileMatrixes.Rows.Count - 1
                 End If
             Next
 
-            cbSRS.DataSource = dt3
+            cbSRS.DataSource = dtTileMatrixes
             cbSRS.DisplayMember = "matrix"
             cbSRS.SelectedIndex = -1
             If SRSSelectedIndex > -1 Then
@@ -152,12 +152,12 @@ Public Class WMTSMapEditor
             MsgBox(ConfigLoader.Config.Lang.getText4Key("Asistant.ERROR.NoMapInfo"), MsgBoxStyle.Information, ConfigLoader.Config.AppName)
         Else
 
-            ' This local shadows the CurService field and is found again by URL, ignoring case.
-            Dim CurService As OGCMaps.Service = Nothing
+            ' The service is found again by URL, ignoring case.
+            Dim service As OGCMaps.Service = Nothing
             ' Services are indexed from 1 here.
             For s As Integer = 1 To ConfigLoader.Config.Services.Count
                 If ConfigLoader.Config.Services.Item(s).URL.ToLower = Me.CurConn.URL.ToLower Then
-                    CurService = ConfigLoader.Config.Services.Item(s)
+                    service = ConfigLoader.Config.Services.Item(s)
                     Exit For
                 End If
             Next 's
@@ -166,7 +166,7 @@ Public Class WMTSMapEditor
                 Me.CurMap.ImageFormat = CType(cbImageFormat.SelectedValue, DataRowView)("format")
                 Me.CurMap.SRS = CType(cbSRS.SelectedValue, DataRowView)("matrix")
 
-                CurService.Maps.Save()
+                service.Maps.Save()
                 ' Reloads the services so the configuration in memory matches what was just saved.
                 ConfigLoader.Config.LoadServices()
                 Me.DialogResult = Windows.Forms.DialogResult.OK

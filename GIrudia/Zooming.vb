@@ -25,11 +25,11 @@ Public Class Zooming
     ''' </summary>
     Public Shared Sub Center(ByVal X As Double, ByVal Y As Double)
         Dim viewctr As ZwSoft.ZwCAD.Geometry.Point3d = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("VIEWCTR") 'Centre actual de la vista
-        Dim ss As ZwSoft.ZwCAD.Geometry.Point2d = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") 'Obtenir quantGeoid es pixels de trama
+        Dim screenSize As ZwSoft.ZwCAD.Geometry.Point2d = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE") ' Screen size in pixels
         Dim viewsize As Double = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("VIEWSIZE") 'Alçada de la finestra en metres
 
         'Calcular la amplada de la finestra en metres
-        Dim w = viewsize * ss.X / ss.Y
+        Dim w = viewsize * screenSize.X / screenSize.Y
 
 
         ZoomWindow(X - w / 2, Y - viewsize / 2, X + w / 2, Y + viewsize / 2)

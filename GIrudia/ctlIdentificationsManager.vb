@@ -78,7 +78,7 @@ Public Class ctlIdentificationsManager
 #Region "Lanzamiento y Realización de Identificaciones"
     'Cargamos los botones de identificaciones desde la configuracion
     Private Sub loadIdentificationButtons()
-        Dim WebC As New Net.WebClient
+        Dim iconClient As New Net.WebClient
         Dim curCol As Integer = 0
         Dim curRow As Integer = 0
         Dim newIdentificationButton As RadioButton
@@ -104,8 +104,8 @@ Public Class ctlIdentificationsManager
             Try
                 ' If the icon cannot be downloaded or decoded, the button uses the "noicon" image
                 ' from the designer's ImageList.
-                Dim IdenImg As Bitmap = Bitmap.FromStream(New IO.MemoryStream(WebC.DownloadData(identInfo.IconURL)))
-                ilIcons.Images.Add(identInfo.ID, IdenImg)
+                Dim iconImage As Bitmap = Bitmap.FromStream(New IO.MemoryStream(iconClient.DownloadData(identInfo.IconURL)))
+                ilIcons.Images.Add(identInfo.ID, iconImage)
                 newIdentificationButton.ImageKey = identInfo.ID
             Catch ex As Exception
                 newIdentificationButton.ImageKey = "noicon"
@@ -190,7 +190,7 @@ Public Class ctlIdentificationsManager
                     CloseAllInfoWindows()
                 End If
                 Dim ident As IdentifyInfo = TryCast(currentIdentButton.Tag, IdentifyInfo)
-                If Not Information.IsNothing(ident) Then
+                If Not IsNothing(ident) Then
                     'Permite identificaciones directas en un servicio y no utilizando solo la informacion de la configuracion.
                     If String.IsNullOrEmpty(ident.URL) Then
                         lbConectingService.Visible = True
@@ -210,14 +210,14 @@ Public Class ctlIdentificationsManager
                     End If
                 End If
             Else
-                If Not Information.IsNothing(currentIdentButton) Then
+                If Not IsNothing(currentIdentButton) Then
                     currentIdentButton.Checked = False
                     currentIdentButton = Nothing
                 End If
             End If
         End If
         ' Reached with a button still set only if the point was taken or no prompt was opened.
-        If Not Information.IsNothing(currentIdentButton) Then
+        If Not IsNothing(currentIdentButton) Then
             RaiseEvent IdentificationStart(TryCast(currentIdentButton.Tag, IdentifyInfo))
         End If
     End Sub
@@ -273,41 +273,41 @@ Public Class ctlIdentificationsManager
     ''' </summary>
     Private Sub DoIdent(ByVal Connection As OgcConnector.OgcConnection, ByVal IdentLayers As String, ByVal LocationX As Double, ByVal LocationY As Double)
         Try
-            If Information.IsNothing(Connection) Then Exit Sub
+            If IsNothing(Connection) Then Exit Sub
             If String.IsNullOrEmpty(IdentLayers) Then Exit Sub
-            Dim gI As New getFeatureInfo(Connection)
-            gI.Info_Format = getInfoFormat(Connection, True)
-            gI.Exceptions_Format = getExceptionFormat(Connection)
-            gI.Query_Layers.Add("~")
-            Dim WMSExtensions As New ExtensionPeticion(ConfigLoader.Config.WMSConnections.getBoundingBoxByURL(Connection.Url.ToLower, ConfigLoader.Config.ActSRID, Nothing), ConfigLoader.Config.ActSRID)
+            Dim gfiRequest As New getFeatureInfo(Connection)
+            gfiRequest.Info_Format = getInfoFormat(Connection, True)
+            gfiRequest.Exceptions_Format = getExceptionFormat(Connection)
+            gfiRequest.Query_Layers.Add("~")
+            Dim peticion As New ExtensionPeticion(ConfigLoader.Config.WMSConnections.getBoundingBoxByURL(Connection.Url.ToLower, ConfigLoader.Config.ActSRID, Nothing), ConfigLoader.Config.ActSRID)
             ' SCREENSIZE is the viewport size in pixels. Sending it as WIDTH/HEIGHT is what makes
             ' X_Pix/Y_Pix below line up with the bounding box.
             Dim MapSize = CType(ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE"), Point2d)
-            gI.Height = MapSize.Y
-            gI.Width = MapSize.X
+            gfiRequest.Height = MapSize.Y
+            gfiRequest.Width = MapSize.X
             ' MASTER 7752
-            gI.Feature_Count = 1
+            gfiRequest.Feature_Count = 1
             ' FIN MASTER 7752
-            gI.BBox.MinX = WMSExtensions.Box.XMin
-            gI.BBox.MinY = WMSExtensions.Box.YMin
-            gI.BBox.MaxX = WMSExtensions.Box.XMax
-            gI.BBox.MaxY = WMSExtensions.Box.YMax
+            gfiRequest.BBox.MinX = peticion.Box.XMin
+            gfiRequest.BBox.MinY = peticion.Box.YMin
+            gfiRequest.BBox.MaxX = peticion.Box.XMax
+            gfiRequest.BBox.MaxY = peticion.Box.YMax
             If ConfigLoader.Config.ActMap.GetType Is GetType(OGCMaps.WMTS) Then
-                gI.BBox.SRS = TryCast(ConfigLoader.Config.ActMap, OGCMaps.WMTS).tileSource.Schema.Srs
+                gfiRequest.BBox.SRS = TryCast(ConfigLoader.Config.ActMap, OGCMaps.WMTS).tileSource.Schema.Srs
                 ' Keeps only the code after the last colon and prefixes "EPSG:", so
                 ' "urn:ogc:def:crs:EPSG::25830" becomes "EPSG:25830". With no colon the whole
                 ' string is kept.
-                gI.BBox.SRS = "EPSG:" & gI.BBox.SRS.Substring(gI.BBox.SRS.LastIndexOf(":") + 1)
+                gfiRequest.BBox.SRS = "EPSG:" & gfiRequest.BBox.SRS.Substring(gfiRequest.BBox.SRS.LastIndexOf(":") + 1)
             Else
-                gI.BBox.SRS = ConfigLoader.Config.ActMap.SRS
+                gfiRequest.BBox.SRS = ConfigLoader.Config.ActMap.SRS
             End If
             ' Maps the picked point to a pixel column inside the bounding box. For example, XMin
             ' 0, XMax 1000, width 500 px and X 250 give 125. If XMax equals XMin, CInt throws and
             ' the Catch below shows QueryError.
-            gI.X_Pix = CInt((LocationX - WMSExtensions.Box.XMin) * (MapSize.X / (WMSExtensions.Box.XMax - WMSExtensions.Box.XMin)))
+            gfiRequest.X_Pix = CInt((LocationX - peticion.Box.XMin) * (MapSize.X / (peticion.Box.XMax - peticion.Box.XMin)))
             ' Rows count down from YMax because image rows start at the top. For example, YMin 0,
             ' YMax 1000, height 400 px and Y 750 give (1000 - 750) * 0.4 = 100.
-            gI.Y_Pix = CInt((WMSExtensions.Box.YMax - LocationY) * (MapSize.Y / (WMSExtensions.Box.YMax - WMSExtensions.Box.YMin)))
+            gfiRequest.Y_Pix = CInt((peticion.Box.YMax - LocationY) * (MapSize.Y / (peticion.Box.YMax - peticion.Box.YMin)))
 
             ' Lanzamos la identificación
             Dim identificaciones = IdentLayers.Split(","c)
@@ -316,7 +316,7 @@ Public Class ctlIdentificationsManager
             For f = 0 To identificaciones.Length - 1
                 lstCapas.Add(identificaciones(f))
             Next
-            Dim infoIdent As New featureInfoResponse(gI, lstCapas, True)
+            Dim infoIdent As New featureInfoResponse(gfiRequest, lstCapas, True)
             ' MASTER 7752
             AddHandler infoIdent.WindowClosed, AddressOf IdentWindowClosed
             AddHandler infoIdent.IdentFinished, AddressOf IdentEnded
@@ -326,8 +326,8 @@ Public Class ctlIdentificationsManager
             pnlAvailableIdentifications.Enabled = False
             identifying = True
             ' MASTER 7752
-            Dim thrConsultaIndent As New Threading.Thread(AddressOf infoIdent.DoNewIdent)
-            thrConsultaIndent.Start()
+            Dim thrConsultaIdent As New Threading.Thread(AddressOf infoIdent.DoNewIdent)
+            thrConsultaIdent.Start()
             ' FIN MASTER 7752
         Catch ex As Exception
             MsgBox(ConfigLoader.Config.Lang.getText4Key("FeatureInfo.ERROR.QueryError"), MsgBoxStyle.Exclamation, ConfigLoader.Config.AppName)
@@ -386,15 +386,15 @@ Public Class ctlIdentificationsManager
 
     Friend Sub ActivateInfo(ByVal identInfo As IdentifyInfo)
         ' Nothing means finish, the same as pressing End.
-        If Information.IsNothing(identInfo) Then
+        If IsNothing(identInfo) Then
             btFinish_Click(Nothing, Nothing)
         Else
             For Each ctl As Control In pnlAvailableIdentifications.Controls
                 If ctl.GetType Is GetType(RadioButton) Then
-                    Dim chkBox As RadioButton = TryCast(ctl, RadioButton)
-                    If chkBox.Tag.Equals(identInfo) Then
+                    Dim identButton As RadioButton = TryCast(ctl, RadioButton)
+                    If identButton.Tag.Equals(identInfo) Then
                         Global.G_Irudia.G_Irudia.MyCommands.myMain.mnuIdentify_Click(Nothing, Nothing)
-                        chkBox.Checked = True
+                        identButton.Checked = True
                     End If
 
                 End If
@@ -417,7 +417,7 @@ Public Class ctlIdentificationsManager
     End Sub
 
     Public Sub CancelIdentification()
-        If Not Information.IsNothing(currentIdentButton) Then
+        If Not IsNothing(currentIdentButton) Then
             currentIdentButton.Checked = False
             currentIdentButton = Nothing
         End If
@@ -441,7 +441,7 @@ Public Class ctlIdentificationsManager
     Private Sub btFinish_TextChanged(sender As Object, e As EventArgs) Handles btFinish.TextChanged
         ' Assumes the panel holds only RadioButtons; any other control would fail the cast.
         For Each rb As RadioButton In pnlAvailableIdentifications.Controls
-            If Not Information.IsNothing(rb.Tag) Then
+            If Not IsNothing(rb.Tag) Then
                 Try
                     rb.Text = TryCast(rb.Tag, IdentifyInfo).IdentNames(ConfigLoader.Config.ActLang)
                 Catch ex As Exception

@@ -39,9 +39,9 @@ Public Class ctlSearches
             lbBusqueda.Text = MySearch.Traductions(MySearch.Traductions(0))
         End If
 
-        Dim aX = 3
-        Dim aY = 3
-        Dim sX = 3
+        Dim LeftPos = 3
+        Dim TopPos = 3
+        Dim ComboSep = 3
 
         ' Levels are 1-based. The handlers find combos by the names "cb1".."cbN" and parse the
         ' level from the text after "cb".
@@ -55,25 +55,25 @@ Public Class ctlSearches
             End If
             NewLabel.AutoSize = True
             NewLabel.Width = 140
-            NewLabel.Left = aX
-            NewLabel.Top = aY
+            NewLabel.Left = LeftPos
+            NewLabel.Top = TopPos
             Panel1.Controls.Add(NewLabel)
             NewLabel.SendToBack()
             ' The combo overlaps the label's last 3 pixels. Each row then advances by the combo
             ' height plus 3.
-            aY = aY + (NewLabel.Height - 3)
+            TopPos = TopPos + (NewLabel.Height - 3)
             Dim NewComboBox As ComboBox = New ComboBox()
             NewComboBox.Name = "cb" & i
             NewComboBox.Width = 294
-            NewComboBox.Left = aX
-            NewComboBox.Top = aY
+            NewComboBox.Left = LeftPos
+            NewComboBox.Top = TopPos
             NewComboBox.Sorted = True
             NewComboBox.AutoCompleteMode = Windows.Forms.AutoCompleteMode.SuggestAppend
             NewComboBox.AutoCompleteSource = Windows.Forms.AutoCompleteSource.ListItems
             AddHandler NewComboBox.SelectedIndexChanged, AddressOf ComboBox_SelectedIndexChanged
             Panel1.Controls.Add(NewComboBox)
             NewComboBox.BringToFront()
-            aY = aY + (NewComboBox.Height + sX)
+            TopPos = TopPos + (NewComboBox.Height + ComboSep)
         Next
 
         ' Only the first level is filled here. Deeper levels fill as selections are made.
@@ -92,31 +92,31 @@ Public Class ctlSearches
     End Sub
     Private Sub ComboBox_SelectedIndexChanged(sender As Object, e As EventArgs)
         If DirectCast(sender, ComboBox).SelectedIndex < 0 Then Exit Sub
-        Dim Num As Integer = sender.name.toString().Substring(2)
-        If Num < MySearch.NumLevels Then
+        Dim NivelActual As Integer = sender.name.toString().Substring(2)
+        If NivelActual < MySearch.NumLevels Then
             ' Every deeper level is emptied, so a choice from another branch can never combine
             ' with the new one.
-            For i = Num + 1 To MySearch.NumLevels
+            For i = NivelActual + 1 To MySearch.NumLevels
                 DirectCast(Panel1.Controls("cb" & i), ComboBox).Items.Clear()
             Next
-            Dim aR As DynamicSearches.Relation
-            If Num > 1 Then
-                ' Walks from the cb1 relation through the selections in cb2..cbNum. For Num = 3,
+            Dim RelationSel As DynamicSearches.Relation
+            If NivelActual > 1 Then
+                ' Walks from the cb1 relation through the selections in cb2..cb<NivelActual>. For NivelActual = 3,
                 ' it looks up cb2's key, then cb3's key, and returns that relation.
-                aR = getSubItemByKey(2, Num, MySearch.Relations(DirectCast(DirectCast(Panel1.Controls("cb1"), ComboBox).SelectedItem, cbItm).Value))
+                RelationSel = getSubItemByKey(2, NivelActual, MySearch.Relations(DirectCast(DirectCast(Panel1.Controls("cb1"), ComboBox).SelectedItem, cbItm).Value))
             Else
-                aR = MySearch.Relations(DirectCast(DirectCast(Panel1.Controls("cb1"), ComboBox).SelectedItem, cbItm).Value)
+                RelationSel = MySearch.Relations(DirectCast(DirectCast(Panel1.Controls("cb1"), ComboBox).SelectedItem, cbItm).Value)
             End If
-            For Each s In aR.Relateds.Keys
-                Dim r As DynamicSearches.Relation = aR.Relateds(s)
+            For Each s In RelationSel.Relateds.Keys
+                Dim r As DynamicSearches.Relation = RelationSel.Relateds(s)
                 Dim aName As String = ""
                 If r.Names.ContainsKey(ConfigLoader.Config.ActLang) Then
                     aName = r.Names(ConfigLoader.Config.ActLang)
                 Else
                     aName = r.Names(r.Names(0))
                 End If
-                ' & binds looser than +, so this names "cb" & (Num + 1).
-                DirectCast(Panel1.Controls("cb" & Num + 1), ComboBox).Items.Add(New cbItm(aName, r.ID))
+                ' & binds looser than +, so this names "cb" & (NivelActual + 1).
+                DirectCast(Panel1.Controls("cb" & NivelActual + 1), ComboBox).Items.Add(New cbItm(aName, r.ID))
             Next
         End If
     End Sub
@@ -139,16 +139,16 @@ Public Class ctlSearches
         ' A change at any level clears all deeper combos, so a selection at the last level was
         ' made under the current earlier choices.
         If DirectCast(Panel1.Controls("cb" & MySearch.NumLevels), ComboBox).SelectedIndex >= 0 Then
-            Dim aR As DynamicSearches.Relation
-            aR = MySearch.Relations(DirectCast(DirectCast(Panel1.Controls("cb1"), ComboBox).SelectedItem, cbItm).Value)
+            Dim RelationSel As DynamicSearches.Relation
+            RelationSel = MySearch.Relations(DirectCast(DirectCast(Panel1.Controls("cb1"), ComboBox).SelectedItem, cbItm).Value)
             If MySearch.NumLevels > 1 Then
                 For i = 2 To MySearch.NumLevels
-                    aR = aR.Relateds(DirectCast(DirectCast(Panel1.Controls("cb" & i), ComboBox).SelectedItem, cbItm).Value)
+                    RelationSel = RelationSel.Relateds(DirectCast(DirectCast(Panel1.Controls("cb" & i), ComboBox).SelectedItem, cbItm).Value)
                 Next
             End If
             ' X1,Y1 is the minimum corner and X2,Y2 the maximum.
-            RaiseEvent SearchMade(aR.BoundingBox.XMin, aR.BoundingBox.YMin,
-                                      aR.BoundingBox.XMax, aR.BoundingBox.YMax, aR.EPSG)
+            RaiseEvent SearchMade(RelationSel.BoundingBox.XMin, RelationSel.BoundingBox.YMin,
+                                      RelationSel.BoundingBox.XMax, RelationSel.BoundingBox.YMax, RelationSel.EPSG)
         Else
             MsgBox(ConfigLoader.Config.Lang.getText4Key("Search.ERROR.EmptyItems"), MsgBoxStyle.Information, ConfigLoader.Config.AppName)
         End If

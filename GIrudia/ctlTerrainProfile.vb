@@ -13,7 +13,7 @@ Public Class ctlTerrainProfile
     ''' </summary>
     Private Shared terrProfiler As PerfilesTerreno.Perfiles = Nothing
     Public Event ProfileCancelled()
-    Dim pjig As Object
+    Dim pjig As BulgePolyJig
     Dim context As SynchronizationContext = SynchronizationContext.Current
     Dim canceling As Boolean = False
 
@@ -47,7 +47,6 @@ Public Class ctlTerrainProfile
     Private Sub RunBulgePolyJig()
         If btRestart.Enabled Then
             Dim doc As Document = Application.DocumentManager.MdiActiveDocument
-            Dim db As Database = doc.Database
             Dim ed As Editor = doc.Editor
 
             Dim cSys As ZwSoft.ZwCAD.EditorInput.CoordinateSystem = ed.CurrentUserCoordinateSystem
@@ -74,7 +73,6 @@ Public Class ctlTerrainProfile
                             res = ed.Drag(jigger)
                         Else
                             ' Reaching the maximum finishes the line: the point just given is the last vertex.
-                            Dim points As List(Of CSTransform.CSPoint) = jigger.Points
                             lbCounter.Text = String.Format(Config.Lang.getText4Key(lbCounter.Tag.ToString), jigger.NumPoints, Config.TerrainProfileMaxVertex)
                             LaunchProfile(jigger.Points)
                             jigger.ClearJig()
@@ -138,7 +136,7 @@ Public Class ctlTerrainProfile
 
     Private Sub btRestart_Click(sender As Object, e As System.EventArgs) Handles btRestart.Click
         If Not IsNothing(pjig) Then
-            CType(pjig, BulgePolyJig).RestartJig()
+            pjig.RestartJig()
             lbCounter.Text = String.Format(Config.Lang.getText4Key(lbCounter.Tag.ToString), "0", Config.TerrainProfileMaxVertex)
             AppActivate(Application.MainWindow.Text) 'el foco a zwcad para que puedan seguir manejándolo con el ratón/teclado
         End If
@@ -147,15 +145,15 @@ Public Class ctlTerrainProfile
     Private Sub LaunchProfile(points As List(Of CSTransform.CSPoint))
         ' The jig's own list only decides which message to show. The points argument is what gets
         ' transformed and sent.
-        Dim poly As List(Of CSTransform.CSPoint) = CType(pjig, BulgePolyJig).Points
+        Dim jigPoints As List(Of CSTransform.CSPoint) = pjig.Points
         Dim in_SRS As String
 
-        If Not IsNothing(poly) Then
-            If poly.Count > 1 Then
+        If Not IsNothing(jigPoints) Then
+            If jigPoints.Count > 1 Then
                 'cojo la proyección en curso
-                If Config.ActMap.GetType Is GetType(OGCMaps.WMTS) Then
-                    Dim rl As OGCMaps.WMTS = CType(Config.ActMap, OGCMaps.WMTS)
-                    in_SRS = rl.tileSource.Schema.Srs
+                If TypeOf Config.ActMap Is OGCMaps.WMTS Then
+                    Dim wmtsMap As OGCMaps.WMTS = CType(Config.ActMap, OGCMaps.WMTS)
+                    in_SRS = wmtsMap.tileSource.Schema.Srs
                     ' Keeps only the code after the last colon, e.g. "...:EPSG::25830" becomes
                     ' "EPSG:25830".
                     in_SRS = "EPSG:" & in_SRS.Substring(in_SRS.LastIndexOf(":") + 1)
@@ -165,11 +163,11 @@ Public Class ctlTerrainProfile
                 'si la capa que estamos mostrando no está en ninguno de los SRS por defecto,
                 'la transformo a 25830
                 If in_SRS <> "EPSG:25830" And in_SRS <> "EPSG:23030" And in_SRS <> "EPSG:4326" Then
-                    Dim ret As New List(Of CSTransform.CSPoint)
+                    Dim transformedPoints As New List(Of CSTransform.CSPoint)
                     For Each csp In points
-                        ret.Add(csp.TransformToCS("EPSG:25830"))
+                        transformedPoints.Add(csp.TransformToCS("EPSG:25830"))
                     Next
-                    points = ret
+                    points = transformedPoints
                 End If
 
                 'llamada al servicio

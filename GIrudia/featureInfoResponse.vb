@@ -14,14 +14,14 @@ Public Class featureInfoResponse
     Public Event WindowClosed(ByVal sender As featureInfoResponse)
     Public Event IdentFinished(ByVal sender As featureInfoResponse)
     Private DSInfo As New DataSet
-    Private TList() As String
+    Private TableTitles() As String
     Private pgFI As getFeatureInfo
     Private pLayers As List(Of String)
     Private pUseProxy As Boolean
     Public StatusMessage As String = ""
     Public WasOK As Boolean = False
 
-    Private OutF As String
+    Private OutputFile As String
     Private Info_Format As String
 
 #Region "Accepta o cancela"
@@ -32,9 +32,9 @@ Public Class featureInfoResponse
 #End Region
 #Region "Nova consulta"
     ''' <summary>
-    ''' realiza una consulta getFetureInfo en el servidor indicado 
+    ''' realiza una consulta getFeatureInfo en el servidor indicado 
     ''' </summary>
-    ''' <param name="gFI">Objeto getFetureInfo</param>
+    ''' <param name="gFI">Objeto getFeatureInfo</param>
     ''' <param name="Layers">veta de capas incluídas en la consulta </param>
     ''' <param name="UseProxy">indica si se debe o no utilizar proxy</param>
     ''' <remarks></remarks>
@@ -56,7 +56,7 @@ Public Class featureInfoResponse
         Dim RequestString As String = pgFI.ToUrlEncodedString
         ' Unique name with no extension yet; the extension is added after the download, once the
         ' content type is known.
-        OutF = Config.TempPath & "gfi" & Guid.NewGuid.ToString
+        OutputFile = Config.TempPath & "gfi" & Guid.NewGuid.ToString
         Info_Format = pgFI.Info_Format
         If pgFI.Info_Format = "text/xml" Then 'Devuelve información alfanumérica
             Dim i As Integer
@@ -102,19 +102,19 @@ Public Class featureInfoResponse
                 ' A layer whose root has no records adds neither a table nor a title.
                 If xmlDoc.ChildNodes(xmlDoc.ChildNodes.Count - 1).ChildNodes.Count > 0 Then
 
-                    ' TList is grown before the table is added, so TList(k) stays the title of
+                    ' TableTitles is grown before the table is added, so TableTitles(k) stays the title of
                     ' DSInfo.Tables(k). It follows the tables, not pLayers.
-                    ReDim Preserve TList(DSInfo.Tables.Count)
-                    TList(DSInfo.Tables.Count) = If(TypeOf Config.ActMap Is WMS, CType(Config.ActMap, WMS).Layers.GetTitle4LayerName(pLayers(i)), pLayers(i))
+                    ReDim Preserve TableTitles(DSInfo.Tables.Count)
+                    TableTitles(DSInfo.Tables.Count) = If(TypeOf Config.ActMap Is WMS, CType(Config.ActMap, WMS).Layers.GetTitle4LayerName(pLayers(i)), pLayers(i))
                     ' Columns come from the first record only. addTableRow fills values by
                     ' position, so every record must carry the same non-hidden attributes in the
                     ' same order. A record with more of them overflows the row array.
-                    Dim dt1 As DataTable = createDataTable(xmlDoc.ChildNodes(xmlDoc.ChildNodes.Count - 1).ChildNodes(0))
+                    Dim layerTable As DataTable = createDataTable(xmlDoc.ChildNodes(xmlDoc.ChildNodes.Count - 1).ChildNodes(0))
                     Dim j As Integer
                     For j = 0 To xmlDoc.ChildNodes(xmlDoc.ChildNodes.Count - 1).ChildNodes.Count - 1
-                        addTableRow(xmlDoc.ChildNodes(xmlDoc.ChildNodes.Count - 1).ChildNodes(j), dt1)
+                        addTableRow(xmlDoc.ChildNodes(xmlDoc.ChildNodes.Count - 1).ChildNodes(j), layerTable)
                     Next
-                    DSInfo.Tables.Add(dt1)
+                    DSInfo.Tables.Add(layerTable)
                 End If
             Next
             If DSInfo.Tables.Count = 0 Then
@@ -125,10 +125,10 @@ Public Class featureInfoResponse
             End If
         Else 'devuelve imagen, otro tipo de formato
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12 Or System.Net.SecurityProtocolType.Tls11
-            Dim cli As WebClient = New System.Net.WebClient()
+            Dim webClient As WebClient = New System.Net.WebClient()
             If Config.UseProxy And pUseProxy Then
-                cli.Proxy = New WebProxy(Config.ProxyServer & ":" & Config.ProxyPort, True, Config.Services.getProxyBypassList.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)) 'no protegido
-                cli.Proxy.Credentials = New NetworkCredential(Config.ProxyUser, Config.ProxyPwd)   'no protegido
+                webClient.Proxy = New WebProxy(Config.ProxyServer & ":" & Config.ProxyPort, True, Config.Services.getProxyBypassList.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)) 'no protegido
+                webClient.Proxy.Credentials = New NetworkCredential(Config.ProxyUser, Config.ProxyPwd)   'no protegido
             End If
             Dim newExtension As String
             Try
@@ -144,7 +144,7 @@ Public Class featureInfoResponse
                     End If
                     Dim response As WebResponse = req.GetResponse()
                     Dim input As Stream = response.GetResponseStream()
-                    Dim output As New FileStream(OutF, FileMode.Create)
+                    Dim output As New FileStream(OutputFile, FileMode.Create)
                     Dim buffer As Byte() = New Byte(255) {}
                     Dim n As Integer = input.Read(buffer, 0, buffer.Length)
                     While (n > 0)
@@ -163,14 +163,14 @@ Public Class featureInfoResponse
                 End Try
                 ' If the first request failed before creating the file, WebClient retries the same
                 ' URL.
-                If Not IO.File.Exists(OutF) Then
-                    cli.DownloadFile(RequestString.Replace("~", String.Join(",", pLayers.ToArray())), OutF)
-                    newExtension = cli.ResponseHeaders("content-type").Split(";")(0).Split("/")(1)
+                If Not IO.File.Exists(OutputFile) Then
+                    webClient.DownloadFile(RequestString.Replace("~", String.Join(",", pLayers.ToArray())), OutputFile)
+                    newExtension = webClient.ResponseHeaders("content-type").Split(";")(0).Split("/")(1)
                 End If
-                If IO.File.Exists(OutF) Then
+                If IO.File.Exists(OutputFile) Then
                     ' An empty file counts as no results.
-                    If (New FileInfo(OutF)).Length > 0 Then
-                        Rename(OutF, OutF & "." & newExtension)
+                    If (New FileInfo(OutputFile)).Length > 0 Then
+                        Rename(OutputFile, OutputFile & "." & newExtension)
                     Else
                         StatusMessage = Config.Lang.getText4Key("FeatureInfo.NoResults")
                         WasOK = False
@@ -183,14 +183,14 @@ Public Class featureInfoResponse
                     RaiseEvent IdentFinished(Me)
                     Exit Sub
                 End If
-                ' OutF must follow the renamed file so the browser and FormClosed find it.
-                OutF &= "." & newExtension
+                ' OutputFile must follow the renamed file so the browser and FormClosed find it.
+                OutputFile &= "." & newExtension
                 WasOK = True
             Catch ex As Exception
                 StatusMessage = ex.Message
                 WasOK = False
             End Try
-            cli.Dispose()
+            webClient.Dispose()
         End If
         RaiseEvent IdentFinished(Me)
     End Sub
@@ -206,11 +206,11 @@ Public Class featureInfoResponse
             ' handlers read them back as numbers.
             lbAct.Text = 1
             lbTot.Text = DSInfo.Tables.Count
-            tbTableName.Text = TList(CInt(lbAct.Text) - 1)
+            tbTableName.Text = TableTitles(CInt(lbAct.Text) - 1)
             ReviewActives()
         Else 'devuelve imagen
             wb.Visible = True
-            wb.Navigate(OutF)
+            wb.Navigate(OutputFile)
         End If
     End Sub
     Private Sub wb_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles wb.DocumentCompleted
@@ -231,17 +231,17 @@ Public Class featureInfoResponse
         Return dt
     End Function
 
-    Private Sub addTableRow(ByVal node As XmlNode, ByVal DataTable As DataTable)
-        Dim aTR(DataTable.Columns.Count - 1) As String
+    Private Sub addTableRow(ByVal node As XmlNode, ByVal table As DataTable)
+        Dim rowValues(table.Columns.Count - 1) As String
         Dim j As Integer = 0
         Dim i As Integer
         For i = 0 To node.Attributes.Count - 1
             If Not isHiddenField(node.Attributes(i).Name) Then
-                aTR(j) = node.Attributes(i).Value
+                rowValues(j) = node.Attributes(i).Value
                 j += 1
             End If
         Next
-        DataTable.Rows.Add(aTR)
+        table.Rows.Add(rowValues)
     End Sub
 
     Private Function isHiddenField(ByVal fieldname As String) As Boolean
@@ -259,12 +259,12 @@ Public Class featureInfoResponse
 
     Private Function translatefield(ByVal fieldname As String) As String
         If Not IsNothing(Config.renamedfields) Then
-            Dim arr As XmlNodeList = Config.renamedfields.SelectNodes("./field[@name='" & fieldname.ToLower & "']")
-            If arr.Count = 1 Then
+            Dim fieldNodes As XmlNodeList = Config.renamedfields.SelectNodes("./field[@name='" & fieldname.ToLower & "']")
+            If fieldNodes.Count = 1 Then
                 ' A translation is used only when exactly one entry matches both the field and the
                 ' current language; otherwise the raw name stays.
-                Dim arrName As XmlNodeList = arr(0).SelectNodes("./name[@lang='" & Config.ActLang & "']")
-                If arrName.Count = 1 Then Return arrName(0).InnerText
+                Dim nameNodes As XmlNodeList = fieldNodes(0).SelectNodes("./name[@lang='" & Config.ActLang & "']")
+                If nameNodes.Count = 1 Then Return nameNodes(0).InnerText
             End If
         End If
         Return fieldname
@@ -272,15 +272,15 @@ Public Class featureInfoResponse
 
     Private Sub btPrev_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btPrev.Click
         lbAct.Text -= 1
-        dgInfo.DataMember = DSInfo.Tables(CInt(lbAct.Text - 1)).TableName
-        tbTableName.Text = TList(CInt(lbAct.Text) - 1)
+        dgInfo.DataMember = DSInfo.Tables(CInt(lbAct.Text) - 1).TableName
+        tbTableName.Text = TableTitles(CInt(lbAct.Text) - 1)
         ReviewActives()
     End Sub
 
     Private Sub btNext_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btNext.Click
         lbAct.Text += 1
-        dgInfo.DataMember = DSInfo.Tables(CInt(lbAct.Text - 1)).TableName
-        tbTableName.Text = TList(CInt(lbAct.Text) - 1)
+        dgInfo.DataMember = DSInfo.Tables(CInt(lbAct.Text) - 1).TableName
+        tbTableName.Text = TableTitles(CInt(lbAct.Text) - 1)
         ReviewActives()
     End Sub
 
@@ -299,10 +299,10 @@ Public Class featureInfoResponse
     ''' Deletion errors are ignored, for example when the browser still holds the file.
     ''' </summary>
     Private Sub featureInfoResponse_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        If Not String.IsNullOrEmpty(OutF) Then
-            If IO.File.Exists(OutF) Then
+        If Not String.IsNullOrEmpty(OutputFile) Then
+            If IO.File.Exists(OutputFile) Then
                 Try
-                    IO.File.Delete(OutF)
+                    IO.File.Delete(OutputFile)
                 Catch ex As Exception
                 End Try
             End If

@@ -1,7 +1,7 @@
 Imports System.Globalization
 
 Public Class getFeatureInfo
-    Private pCOnn As OgcConnector.OgcConnection
+    Private pConn As OgcConnector.OgcConnection
     Private operation As String = "GetFeatureInfo"
     Public BBox As OgcConnector.BoundingBox = New OgcConnector.BoundingBox
     Public Query_Layers As New List(Of String)
@@ -10,13 +10,13 @@ Public Class getFeatureInfo
     Public Feature_Count As Integer
 
     Sub New(Connection As OgcConnector.OgcConnection)
-        pCOnn = Connection
+        pConn = Connection
     End Sub
     'el bbox debe estar en grados y formato bbox=xmin, ymin, xmax, ymax
     Public Function ToUrlEncodedString() As String
 
         Dim sSalida As String
-        sSalida = pCOnn.Url
+        sSalida = pConn.Url
         ' A base URL that already has a query string gets the request appended with & instead of
         ' ?.
         If sSalida.IndexOf("?") > 0 Then
@@ -24,12 +24,12 @@ Public Class getFeatureInfo
         Else
             sSalida = sSalida & "?request=" & operation
         End If
-        sSalida = sSalida & "&version=" & pCOnn.Capabilities.Version
+        sSalida = sSalida & "&version=" & pConn.Capabilities.Version
         Dim iMajor, iMinor, iRelease As Integer
         iMajor = 0 : iMinor = 0 : iRelease = 0
         ' The version needs three numeric parts separated by dots, such as "1.3.0"; anything else
         ' throws here.
-        Dim sVersion() As String = pCOnn.Capabilities.Version.Split(New Char() {"."c})
+        Dim sVersion() As String = pConn.Capabilities.Version.Split(New Char() {"."c})
         iMajor = CInt(sVersion(0))
         iMinor = CInt(sVersion(1))
         iRelease = CInt(sVersion(2))
@@ -67,7 +67,7 @@ Public Class getFeatureInfo
         sSalida = sSalida & "&exceptions=" & Exceptions_Format
 
 
-        sSalida = sSalida & "&servicename=" & pCOnn.Capabilities.Service.Name.Trim
+        sSalida = sSalida & "&servicename=" & pConn.Capabilities.Service.Name.Trim
         Return sSalida
 
     End Function
