@@ -29,7 +29,7 @@ Module GetPoint
         Catch ex As Exception
         End Try
 
-        If CType(ConfigLoader.Config.ActMap, Object).GetType = GetType(OGCMaps.WMTS) Then
+        If TypeOf ConfigLoader.Config.ActMap Is OGCMaps.WMTS Then
             CRSString = CType(ConfigLoader.Config.ActMap, OGCMaps.WMTS).tileSource.Schema.Srs
             ' Keeps only the text after the last colon, e.g. "urn:ogc:def:crs:EPSG::1234" becomes
             ' "EPSG:1234".

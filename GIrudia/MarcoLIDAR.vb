@@ -10,17 +10,16 @@ Class MarcoLIDAR
     Friend Shared Sub DrawGuideLines(XMin As Double, YMin As Double, XMax As Double, YMax As Double)
         Dim doc As ZwSoft.ZwCAD.ApplicationServices.Document = ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
         Dim editor As Editor = doc.Editor
-        Dim db As ZwSoft.ZwCAD.DatabaseServices.Database = ZwSoft.ZwCAD.DatabaseServices.HostApplicationServices.WorkingDatabase
         Using trans As Transaction = doc.TransactionManager.StartTransaction
             Using ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.LockDocument
 
                 Try
                     ' Each edge starts where the previous one ended, going round from (XMin, YMin)
                     ' back to it.
-                    editor.DrawVector(New Point3d(XMin, YMin, 0), New ZwSoft.ZwCAD.Geometry.Point3d(XMin, YMax, 0), 50, False)
-                    editor.DrawVector(New Point3d(XMin, YMax, 0), New ZwSoft.ZwCAD.Geometry.Point3d(XMax, YMax, 0), 50, False)
-                    editor.DrawVector(New Point3d(XMax, YMax, 0), New ZwSoft.ZwCAD.Geometry.Point3d(XMax, YMin, 0), 50, False)
-                    editor.DrawVector(New Point3d(XMax, YMin, 0), New ZwSoft.ZwCAD.Geometry.Point3d(XMin, YMin, 0), 50, False)
+                    editor.DrawVector(New Point3d(XMin, YMin, 0), New Point3d(XMin, YMax, 0), 50, False)
+                    editor.DrawVector(New Point3d(XMin, YMax, 0), New Point3d(XMax, YMax, 0), 50, False)
+                    editor.DrawVector(New Point3d(XMax, YMax, 0), New Point3d(XMax, YMin, 0), 50, False)
+                    editor.DrawVector(New Point3d(XMax, YMin, 0), New Point3d(XMin, YMin, 0), 50, False)
                     trans.Commit()
 
 
