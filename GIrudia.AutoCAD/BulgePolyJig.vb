@@ -57,8 +57,8 @@ Friend Class BulgePolyJig
         _ucs = ucs
 
         ' determine plane
-        Dim CS As CoordinateSystem3d = ucs.CoordinateSystem3d
-        Dim normal As Vector3d = CS.Zaxis
+        Dim coordSystem As CoordinateSystem3d = ucs.CoordinateSystem3d
+        Dim normal As Vector3d = coordSystem.Zaxis
         _plane = New Plane(Point3d.Origin, normal)
 
         ' config the polyline's properties
@@ -68,7 +68,7 @@ Friend Class BulgePolyJig
         ' The elevation is the signed distance from the UCS origin to the plane through the world
         ' origin with the UCS normal. Example: normal (0,0,1) and origin (0,0,5) give vec
         ' (0,0,-5), which is not codirectional, so the elevation is 5.
-        Dim vec As Vector3d = CS.Origin.Project(_plane, normal) - CS.Origin
+        Dim vec As Vector3d = coordSystem.Origin.Project(_plane, normal) - coordSystem.Origin
         pline.Elevation = If(vec.IsCodirectionalTo(normal), -vec.Length, vec.Length)
 
         If ConfigLoader.Config.ActMap.GetType() Is GetType(WMTS) Then
@@ -92,7 +92,7 @@ Friend Class BulgePolyJig
     Private ActSRS As String
 #Region "Sampler and Update"
 
-    Protected Overloads Overrides Function Sampler(ByVal prompts As JigPrompts) As SamplerStatus
+    Protected Overrides Function Sampler(ByVal prompts As JigPrompts) As SamplerStatus
         Dim opts As New JigPromptPointOptions()
         opts.UserInputControls = Autodesk.AutoCAD.EditorInput.UserInputControls.Accept3dCoordinates Or _
           Autodesk.AutoCAD.EditorInput.UserInputControls.AnyBlankTerminatesInput Or _
@@ -220,8 +220,8 @@ Friend Class BulgePolyJig
         Try
             numPts = (TryCast(Me.Entity, Polyline)).NumberOfVertices
         Catch ex As System.Exception
-            ' Nothing assigns 0 to an Integer, so NumPoints reports 0 on failure.
-            numPts = Nothing
+            ' NumPoints reports 0 on failure.
+            numPts = 0
         End Try
     End Sub
     Friend ReadOnly Property NumPoints() As Integer
@@ -239,10 +239,10 @@ Friend Class BulgePolyJig
             pts = New List(Of CSPoint)
             Dim pl As Polyline = TryCast(Me.Entity, Polyline)
             For i As Integer = 0 To pl.NumberOfVertices - 1
-                Dim p2dAux As Point2d = pl.GetPoint2dAt(i)
+                Dim vertex As Point2d = pl.GetPoint2dAt(i)
                 ' Every point carries the active map SRS. The dummy vertex is included. Points is
                 ' Nothing if reading fails.
-                pts.Add(New CSPoint(p2dAux.X, p2dAux.Y, ActSRS))
+                pts.Add(New CSPoint(vertex.X, vertex.Y, ActSRS))
             Next
         Catch ex As System.Exception
             pts = Nothing

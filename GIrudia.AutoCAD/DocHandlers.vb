@@ -7,7 +7,7 @@ Module DocHandlers
     ' API que nos informa del estado de una tecla del teclado
     Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Integer) As Short
     Private tmr As Timer = Nothing
-    Private tmrO As Object
+    Private timerDocument As Object
 #End Region
 
     ''' <summary>
@@ -52,16 +52,16 @@ Module DocHandlers
 
     Public Sub cmdEnded(ByVal o As Object, ByVal e As Autodesk.AutoCAD.ApplicationServices.CommandEventArgs)
         If ConfigLoader.Config.AutoRequest Then
-            Dim mg1 As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
-            Dim mg2 As MapGettingFunctions = getDocMapGetter(Nothing, o, Threading.SynchronizationContext.Current)
+            Dim activeGetter As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
+            Dim senderGetter As MapGettingFunctions = getDocMapGetter(Nothing, o, Threading.SynchronizationContext.Current)
             ' Acts only when the event's document is the active one, so a background drawing never
             ' triggers a request.
-            If Not IsNothing(mg1) AndAlso Not IsNothing(mg2) AndAlso mg1.Equals(mg2) Then
+            If Not IsNothing(activeGetter) AndAlso Not IsNothing(senderGetter) AndAlso activeGetter.Equals(senderGetter) Then
                 Try
                     ' Only ZOOM and MAPUICMDPICKSET trigger a redraw on command end; other
                     ' commands rely on the pointer and view handlers.
                     If e.GlobalCommandName = "ZOOM" Or e.GlobalCommandName = "MAPUICMDPICKSET" Then
-                        getDocMapGetter(Nothing, o, Threading.SynchronizationContext.Current).GetBG(True)
+                        senderGetter.GetBG(True)
                     End If
                 Catch ex As Exception
                 End Try
@@ -71,32 +71,31 @@ Module DocHandlers
 
     Public Sub cmdPointed(ByVal o As Object, ByVal e As Autodesk.AutoCAD.EditorInput.PointMonitorEventArgs)
         If ConfigLoader.Config.AutoRequest Then
-            Dim mg1 As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
-            Dim mg2 As MapGettingFunctions = getDocMapGetter(Nothing, DirectCast(o, Autodesk.AutoCAD.EditorInput.Editor).Document, Threading.SynchronizationContext.Current)
-            If Not IsNothing(mg1) AndAlso Not IsNothing(mg2) AndAlso mg1.Equals(mg2) Then
-                Dim doc As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
+            Dim activeGetter As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
+            Dim senderGetter As MapGettingFunctions = getDocMapGetter(Nothing, DirectCast(o, Autodesk.AutoCAD.EditorInput.Editor).Document, Threading.SynchronizationContext.Current)
+            If Not IsNothing(activeGetter) AndAlso Not IsNothing(senderGetter) AndAlso activeGetter.Equals(senderGetter) Then
                 Try
                     ' In a layout, CVPORT 1 means the user is on the paper sheet itself, not
                     ' inside a viewport, so no map is requested there.
-                    If doc.oldSpace = Autodesk.AutoCAD.DatabaseServices.LayoutManager.Current.CurrentLayout Then
-                        If Not String.Equals(doc.oldSpace, "model", StringComparison.InvariantCultureIgnoreCase) Then
+                    If activeGetter.oldSpace = Autodesk.AutoCAD.DatabaseServices.LayoutManager.Current.CurrentLayout Then
+                        If Not String.Equals(activeGetter.oldSpace, "model", StringComparison.InvariantCultureIgnoreCase) Then
                             If Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("CVPORT") = 1 Then
                                 Exit Sub
                             End If
                         End If
                     Else
                         ' On a layout switch the space is recorded and the request goes ahead.
-                        doc.oldSpace = Autodesk.AutoCAD.DatabaseServices.LayoutManager.Current.CurrentLayout
+                        activeGetter.oldSpace = Autodesk.AutoCAD.DatabaseServices.LayoutManager.Current.CurrentLayout
                     End If
-                    Dim ex As New ExtensionPeticion(ConfigLoader.Config.getServiceBox, ConfigLoader.Config.ActSRID)
+                    Dim peticion As New ExtensionPeticion(ConfigLoader.Config.getServiceBox, ConfigLoader.Config.ActSRID)
                     ' Fires on every pointer move, so it compares the view width and box with the
                     ' last request; moving without panning or zooming fetches nothing.
-                    If (doc.oldSize <> ex.ViewSize) Or (doc.oldBox <> ex.Box.toString("; ")) Then
-                        doc.GetBG(True)
+                    If (activeGetter.oldSize <> peticion.ViewSize) Or (activeGetter.oldBox <> peticion.Box.toString("; ")) Then
+                        activeGetter.GetBG(True)
                         ' The stored values are updated only after GetBG returns, so a failing
                         ' request is retried on the next move.
-                        doc.oldSize = ex.ViewSize
-                        doc.oldBox = ex.Box.toString("; ")
+                        activeGetter.oldSize = peticion.ViewSize
+                        activeGetter.oldBox = peticion.Box.toString("; ")
                     End If
                 Catch ex As Exception
                 End Try
@@ -106,15 +105,15 @@ Module DocHandlers
 
     Public Sub viewChanged(ByVal o As Object, ByVal e As EventArgs)
         If ConfigLoader.Config.AutoRequest Then
-            Dim mg1 As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
-            Dim mg2 As MapGettingFunctions = getDocMapGetter(Nothing, DirectCast(o, Document), Threading.SynchronizationContext.Current)
-            If Not IsNothing(mg1) AndAlso Not IsNothing(mg2) AndAlso mg1.Equals(mg2) Then
+            Dim activeGetter As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
+            Dim senderGetter As MapGettingFunctions = getDocMapGetter(Nothing, DirectCast(o, Document), Threading.SynchronizationContext.Current)
+            If Not IsNothing(activeGetter) AndAlso Not IsNothing(senderGetter) AndAlso activeGetter.Equals(senderGetter) Then
                 Try
                     ' Debounces view changes: each change restarts the 500 ms timer, so one
-                    ' request follows a burst of changes. tmrO keeps the document of the first
+                    ' request follows a burst of changes. timerDocument keeps the document of the first
                     ' change in the burst.
                     If IsNothing(tmr) Then
-                        tmrO = o
+                        timerDocument = o
                         tmr = New Timer()
                         tmr.Interval = 500
                         AddHandler tmr.Tick, AddressOf tmrTick
@@ -131,17 +130,17 @@ Module DocHandlers
     Private Sub tmrTick()
         ' While any polled key or button reports a press, the timer keeps running and this check
         ' repeats every 500 ms, so the map waits until the drag or wheel action ends.
-        If GetAsyncKeyState(4) = 0 AndAlso GetAsyncKeyState(1) = 0 AndAlso GetAsyncKeyState(2) = 0 AndAlso GetAsyncKeyState(5) = 0 AndAlso GetAsyncKeyState(6) = 0 Then
+        If GetAsyncKeyState(System.Windows.Forms.Keys.MButton) = 0 AndAlso GetAsyncKeyState(System.Windows.Forms.Keys.LButton) = 0 AndAlso GetAsyncKeyState(System.Windows.Forms.Keys.RButton) = 0 AndAlso GetAsyncKeyState(System.Windows.Forms.Keys.XButton1) = 0 AndAlso GetAsyncKeyState(System.Windows.Forms.Keys.XButton2) = 0 Then
             tmr.Stop()
-            Dim mg1 As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
-            Dim mg2 As MapGettingFunctions = getDocMapGetter(Nothing, tmrO, Threading.SynchronizationContext.Current)
-            If Not IsNothing(mg1) AndAlso Not IsNothing(mg2) AndAlso mg1.Equals(mg2) Then
-                mg2.GetBG(True)
+            Dim activeGetter As MapGettingFunctions = getActiveDocMapGetter(Nothing, Threading.SynchronizationContext.Current)
+            Dim senderGetter As MapGettingFunctions = getDocMapGetter(Nothing, timerDocument, Threading.SynchronizationContext.Current)
+            If Not IsNothing(activeGetter) AndAlso Not IsNothing(senderGetter) AndAlso activeGetter.Equals(senderGetter) Then
+                senderGetter.GetBG(True)
             End If
             ' The timer is discarded after firing so the next view change starts a new burst.
             tmr.Dispose()
             tmr = Nothing
-            tmrO = Nothing
+            timerDocument = Nothing
         End If
     End Sub
 

@@ -77,29 +77,29 @@ Public Class MapGettingFunctions
             ' Place an instance of RasterVariables into the dictionary
             Using MyDoc.LockDocument
                 If Not IsNothing(nod) Then
-                    Dim rv As RasterVariables
+                    Dim rasterVars As RasterVariables
                     If nod.Contains("ACAD_IMAGE_VARS") Then
-                        Dim rvarsId As ObjectId = nod.GetAt("ACAD_IMAGE_VARS")
-                        rv = tr.GetObject(rvarsId, OpenMode.ForWrite)
+                        Dim rasterVarsId As ObjectId = nod.GetAt("ACAD_IMAGE_VARS")
+                        rasterVars = tr.GetObject(rasterVarsId, OpenMode.ForWrite)
                     Else
-                        rv = New RasterVariables
+                        rasterVars = New RasterVariables
                         ' The dictionary was opened ForRead and must be upgraded before SetAt.
                         nod.UpgradeOpen()
-                        nod.SetAt("ACAD_IMAGE_VARS", rv)
-                        tr.AddNewlyCreatedDBObject(rv, True)
+                        nod.SetAt("ACAD_IMAGE_VARS", rasterVars)
+                        tr.AddNewlyCreatedDBObject(rasterVars, True)
                     End If
 
                     ' Commit is reached only when ImageFrame has to change. Leaving the Using
                     ' without Commit aborts the transaction and everything done in it.
-                    If rv.ImageFrame <> Config.IMAGEFRAME Then
-                        rv.ImageFrame = Config.IMAGEFRAME
+                    If rasterVars.ImageFrame <> Config.IMAGEFRAME Then
+                        rasterVars.ImageFrame = Config.IMAGEFRAME
                         tr.Commit()
                     End If
                 End If
             End Using
         End Using
 
-        'manejadorera
+        'manejadores
         ceh = New Autodesk.AutoCAD.ApplicationServices.CommandEventHandler(AddressOf DocHandlers.cmdEnded)
         ' The handlers are kept in fields so Dispose removes exactly these delegates.
         AddHandler MyDoc.CommandEnded, ceh
@@ -322,7 +322,6 @@ Public Class MapGettingFunctions
                 CurrentScale = ExtPeticion.Escala
             End If
 
-            Dim ThServiceWMS = Config.Services.ItemById(Config.ActServiceID)
             Dim TilesMatrix As New TileMatrix With {.EPSG = Config.ActSRID,
                                                     .eScale = ExtPeticion.Escala,
                                                     .BottomRightPointX = Config.getServiceBox.XMax,
@@ -466,23 +465,23 @@ Public Class MapGettingFunctions
             Directory.CreateDirectory(theTempPath)
         End If
 
-        Dim MapExt As String = ""
+        Dim format As String = ""
         If Not IsNothing(Re.Tile) Then
             ' Turns a MIME type into a file extension. For example, "image/png;mode=8bit" gives
             ' "png". The format must contain a "/" or the index 1 lookup throws.
-            MapExt = DirectCast(ActMapi, OGCMaps.WMS).ImageFormat.Split("/")(1).Split(";")(0)
+            format = DirectCast(ActMapi, OGCMaps.WMS).ImageFormat.Split("/")(1).Split(";")(0)
         ElseIf Not IsNothing(Re.TMSTile) Then
             If ActMapi.GetType Is GetType(OGCMaps.WMTS) Then
-                MapExt = DirectCast(ActMapi, OGCMaps.WMTS).tileSource.Schema.Format
+                format = DirectCast(ActMapi, OGCMaps.WMTS).tileSource.Schema.Format
                 ' WMTS formats are MIME types such as "image/jpeg", so "jpeg" is kept. The TMS
                 ' format is used unchanged as the extension.
-                MapExt = MapExt.Substring(MapExt.LastIndexOf("/") + 1)
+                format = format.Substring(format.LastIndexOf("/") + 1)
             Else
-                MapExt = DirectCast(ActMapi, OGCMaps.TMS).tileSource.Schema.Format
+                format = DirectCast(ActMapi, OGCMaps.TMS).tileSource.Schema.Format
             End If
         End If
 
-        Dim fichSalida As String = theTempPath & "\" & keyImg & "." & MapExt
+        Dim fichSalida As String = theTempPath & "\" & keyImg & "." & format
 
         ' A file left from an earlier download is reused without any network request.
         If Not File.Exists(fichSalida) Then
@@ -689,17 +688,17 @@ CanelledTile:
         'Si no hay ArchivoSalida (error de descarga) o el raster que he pedido no es el mismo que ha descargado
         'no lo cargo
         Dim ExtPeticion As New ExtensionPeticion(Config.getServiceBox(), Config.ActSRID)
-        Dim csId As Long = TileInfo.TileScale
+        Dim tileScale As Long = TileInfo.TileScale
         ' Draws only a non-empty file whose tile scale is the current scale, or -1 for the single
         ' whole-view image from getMapImage. Tiles that finish after the user changed scale are
         ' skipped here.
-        If File.Exists(ArchivoSalida) AndAlso New FileInfo(ArchivoSalida).Length > 0 AndAlso (csId = ExtPeticion.Escala Or csId = -1) Then
+        If File.Exists(ArchivoSalida) AndAlso New FileInfo(ArchivoSalida).Length > 0 AndAlso (tileScale = ExtPeticion.Escala Or tileScale = -1) Then
             If TileInfo.TileHeight = Config.TileHeight Then
                 tileInflate(TileInfo)
             End If
             ' The whole-view image replaces all earlier imagery, so existing rasters are erased
             ' first.
-            If csId = -1 Then
+            If tileScale = -1 Then
                 RemoveBG()
             End If
             RasterManager.InsertRaster(ArchivoSalida, DirectCast(Config.ActMap, OGCMaps.WMS).Transparent, New Point3d(TileInfo.XMin, TileInfo.YMin, 0.0), New Point3d(TileInfo.XMax, TileInfo.YMax, 0.0), MyDoc)
@@ -769,7 +768,6 @@ CanelledTile:
                 Return
             End If
 
-            Dim SCREENSIZE As Point2d = Autodesk.AutoCAD.ApplicationServices.Application.GetSystemVariable("SCREENSIZE")
 
             Dim TheGetMapRequest As New OgcConnector.OgcMapRequest
             TheGetMapRequest.Width = LAncho

@@ -26,16 +26,16 @@ Public Class MyPlugin
         '' Added as a fix for the TrustedPath error when running in vlisp with non-trusted folder 09/24/2010
         If (AutoCADApplication.Version.Major = 19 And AutoCADApplication.Version.Minor > 0) Or AutoCADApplication.Version.Major > 19 Then
             ' TRUSTEDPATHS is a semicolon-separated list of folders.
-            Dim mTPath As String = CType(AutoCADApplication.GetSystemVariable("TRUSTEDPATHS"), String)
+            Dim TrustedPaths As String = CType(AutoCADApplication.GetSystemVariable("TRUSTEDPATHS"), String)
 
             Dim MyPath As String = GenericFunctions.getMyPath()
             ' Wrapping both the list and the path in ';' makes only a whole entry count as a
             ' match, so a folder that is merely part of a longer entry is still added.
-            If (";" & mTPath & ";").IndexOf(";" & MyPath & ";") < 0 Then
-                If mTPath <> "" AndAlso Not mTPath.EndsWith(";") Then
-                    mTPath = mTPath & ";"
+            If (";" & TrustedPaths & ";").IndexOf(";" & MyPath & ";") < 0 Then
+                If TrustedPaths <> "" AndAlso Not TrustedPaths.EndsWith(";") Then
+                    TrustedPaths = TrustedPaths & ";"
                 End If
-                AutoCADApplication.SetSystemVariable("TRUSTEDPATHS", mTPath & MyPath & ";")
+                AutoCADApplication.SetSystemVariable("TRUSTEDPATHS", TrustedPaths & MyPath & ";")
             End If
 
         End If

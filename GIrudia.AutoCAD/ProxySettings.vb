@@ -29,12 +29,12 @@ Public Class ProxySettings
 
         For index As Integer = 1 To ConfigLoader.Config.Services.Count
             If ConfigLoader.Config.Services.Item(index).URL.Split("/"c).Length > 2 Then
-                Dim ParsedLine As String = ConfigLoader.Config.Services.Item(index).URL.Split("/"c)(2)
-                If (ServerList & ",,,").IndexOf("," & ParsedLine & ",") < 0 Then
+                Dim Host As String = ConfigLoader.Config.Services.Item(index).URL.Split("/"c)(2)
+                If (ServerList & ",,,").IndexOf("," & Host & ",") < 0 Then
                     ' A shared host's box takes the UseProxy value of the first service seen with
                     ' it.
                     lstServices.Items.Add(ConfigLoader.Config.Services.Item(index).URL.Split("/"c)(2), ConfigLoader.Config.Services.Item(index).UseProxy)
-                    ServerList &= "," & ParsedLine
+                    ServerList &= "," & Host
                 End If
             End If
         Next
@@ -46,7 +46,7 @@ Public Class ProxySettings
 
     Public Function LimitTextInput(ByVal source As Char) As Char
         ' Allow the backspace key
-        If AscW(source) <> 8 AndAlso InStr("0123456789", source) = 0 Then
+        If source <> ChrW(Keys.Back) AndAlso InStr("0123456789", source) = 0 Then
             LimitTextInput = vbNullChar
         Else
             LimitTextInput = source

@@ -7,22 +7,22 @@ Imports System.Windows.Forms.VisualStyles
 Public Class RadioButtonList
     Inherits ListBox
 
-    Private s As Size
+    Private glyphSize As Size
 
     Public Sub New()
         Me.DrawMode = System.Windows.Forms.DrawMode.OwnerDrawFixed
         Using g As Graphics = Graphics.FromHwnd(IntPtr.Zero)
             ' The glyph size is measured once with a screen graphics context and used to
             ' centre the glyph in each row.
-            s = RadioButtonRenderer.GetGlyphSize(g, RadioButtonState.CheckedNormal)
+            glyphSize = RadioButtonRenderer.GetGlyphSize(g, RadioButtonState.CheckedNormal)
         End Using
     End Sub
 
     Protected Overrides Sub OnDrawItem(ByVal e As DrawItemEventArgs)
         ' With an empty list the control's name is drawn instead of an item.
         Dim itemText As String = If(Me.Items.Count > 0, Me.GetItemText(Me.Items(e.Index)), Me.Name)
-        Dim r As Rectangle = e.Bounds
-        Dim p As Point
+        Dim bounds As Rectangle = e.Bounds
+        Dim location As Point
         Dim flags As TextFormatFlags = TextFormatFlags.NoPrefix
         Dim selected As Boolean = (e.State And DrawItemState.Selected) = DrawItemState.Selected
         Dim state As RadioButtonState = If(selected, _
@@ -32,25 +32,24 @@ Public Class RadioButtonList
         If Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes Then
             ' The glyph is centred in a square of row height at the right edge. Example:
             ' ItemHeight 15 and glyph width 13 give an offset of 1.
-            p = New Point(CInt(r.Right - r.Height + (Me.ItemHeight - s.Width) / 2), CInt(r.Top + (Me.ItemHeight - s.Height) / 2))
-            r = New Rectangle(r.Left, r.Top, r.Width - r.Height, r.Height)
+            location = New Point(CInt(bounds.Right - bounds.Height + (Me.ItemHeight - glyphSize.Width) / 2), CInt(bounds.Top + (Me.ItemHeight - glyphSize.Height) / 2))
+            bounds = New Rectangle(bounds.Left, bounds.Top, bounds.Width - bounds.Height, bounds.Height)
             flags = flags Or TextFormatFlags.RightToLeft Or TextFormatFlags.Right
         Else
-            p = New Point(CInt(r.Left + (Me.ItemHeight - s.Width) / 2), CInt(r.Top + (Me.ItemHeight - s.Height) / 2))
+            location = New Point(CInt(bounds.Left + (Me.ItemHeight - glyphSize.Width) / 2), CInt(bounds.Top + (Me.ItemHeight - glyphSize.Height) / 2))
             ' The text area is moved past the glyph square.
-            r = New Rectangle(r.Left + r.Height, r.Top, r.Width - r.Height, r.Height)
+            bounds = New Rectangle(bounds.Left + bounds.Height, bounds.Top, bounds.Width - bounds.Height, bounds.Height)
         End If
 
-        ' fg is the fill colour and bg is the text colour.
-        Dim fg As Color = If(selected, If(Me.Enabled, SystemColors.Highlight, SystemColors.InactiveBorder), Me.BackColor)
-        Dim bg As Color = If(selected, If(Me.Enabled, SystemColors.HighlightText, SystemColors.GrayText), Me.ForeColor)
+        Dim back As Color = If(selected, If(Me.Enabled, SystemColors.Highlight, SystemColors.InactiveBorder), Me.BackColor)
+        Dim textColor As Color = If(selected, If(Me.Enabled, SystemColors.HighlightText, SystemColors.GrayText), Me.ForeColor)
 
-        Using b As New SolidBrush(fg)
-            e.Graphics.FillRectangle(b, e.Bounds)
+        Using brush As New SolidBrush(back)
+            e.Graphics.FillRectangle(brush, e.Bounds)
         End Using
 
-        RadioButtonRenderer.DrawRadioButton(e.Graphics, p, state)
-        TextRenderer.DrawText(e.Graphics, itemText, Me.Font, r, bg, fg, flags)
+        RadioButtonRenderer.DrawRadioButton(e.Graphics, location, state)
+        TextRenderer.DrawText(e.Graphics, itemText, Me.Font, bounds, textColor, back, flags)
         e.DrawFocusRectangle()
         MyBase.OnDrawItem(e)
     End Sub

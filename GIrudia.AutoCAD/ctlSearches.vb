@@ -36,23 +36,23 @@ Public Class ctlSearches
         ' after "cb", so the names must keep this form.
         For ThisLevel As Integer = 1 To MySearch.NumLevels
             'Crea el label
-            Dim aux As New Label
-            aux.Name = "lb" & ThisLevel
+            Dim NewLabel As New Label
+            NewLabel.Name = "lb" & ThisLevel
             'Coge el texto asociado a la búsqueda
             If MySearch.Levels(ThisLevel).ContainsKey(Config.ActLang) Then
-                aux.Text = MySearch.Levels(ThisLevel)(Config.ActLang)
+                NewLabel.Text = MySearch.Levels(ThisLevel)(Config.ActLang)
             Else
-                aux.Text = MySearch.Levels(ThisLevel)(MySearch.Levels(ThisLevel)(0))
+                NewLabel.Text = MySearch.Levels(ThisLevel)(MySearch.Levels(ThisLevel)(0))
             End If
-            aux.AutoSize = True
-            aux.Width = 140
-            aux.Left = LeftPos
-            aux.Top = TopPos
-            Panel1.Controls.Add(aux)
-            aux.SendToBack()
+            NewLabel.AutoSize = True
+            NewLabel.Width = 140
+            NewLabel.Left = LeftPos
+            NewLabel.Top = TopPos
+            Panel1.Controls.Add(NewLabel)
+            NewLabel.SendToBack()
             ' The next row starts 3 pixels above the label's bottom. SendToBack and BringToFront
             ' keep the combo box on top where the two overlap.
-            TopPos += aux.Height - 3
+            TopPos += NewLabel.Height - 3
             'Crea el combobox
             Dim cbox As New ComboBox
             cbox.Name = "cb" & ThisLevel
@@ -150,7 +150,7 @@ Public Class ctlSearches
                 Next
             End If
             ' Sends the bounding box and the EPSG code, as text, of the deepest selected relation.
-            RaiseEvent SearchMade(CurrentRelation.BoundingBox.XMin, CurrentRelation.BoundingBox.YMin, CurrentRelation.BoundingBox.XMax, CurrentRelation.BoundingBox.YMax, CStr(CurrentRelation.EPSG))
+            RaiseEvent SearchMade(CurrentRelation.BoundingBox.XMin, CurrentRelation.BoundingBox.YMin, CurrentRelation.BoundingBox.XMax, CurrentRelation.BoundingBox.YMax, CurrentRelation.EPSG)
         Else
             MsgBox(Config.Lang.getText4Key("Search.ERROR.EmptyItems"), MsgBoxStyle.Information, Config.AppName)
         End If

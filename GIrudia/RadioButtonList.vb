@@ -56,14 +56,14 @@ Public Class RadioButtonList
             bounds = New Rectangle(bounds.Left + bounds.Height, bounds.Top, bounds.Width - bounds.Height, bounds.Height)
         End If
         Dim back As Color = If(selected, If(MyBase.Enabled, SystemColors.Highlight, SystemColors.InactiveBorder), MyBase.BackColor)
-        Dim colors As Color = If(selected, If(MyBase.Enabled, SystemColors.HighlightText, SystemColors.GrayText), MyBase.ForeColor)
+        Dim textColor As Color = If(selected, If(MyBase.Enabled, SystemColors.HighlightText, SystemColors.GrayText), MyBase.ForeColor)
         Using brush As SolidBrush = New SolidBrush(back)
             ' Fills the full row, glyph square included, so the selection colour spans the whole
             ' item.
             e.Graphics.FillRectangle(brush, e.Bounds)
         End Using
         RadioButtonRenderer.DrawRadioButton(e.Graphics, location, state)
-        TextRenderer.DrawText(e.Graphics, itemText, MyBase.Font, bounds, colors, back, flags)
+        TextRenderer.DrawText(e.Graphics, itemText, MyBase.Font, bounds, textColor, back, flags)
         e.DrawFocusRectangle()
 
         ' The DrawItem event is raised after the custom drawing, so handlers draw on top of it.
