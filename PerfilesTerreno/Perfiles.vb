@@ -49,7 +49,7 @@ Public Class Perfiles
                              Throw New InvalidDataException(If(info.messages?.warning, lang.getText4Key("TerrainProfile.ERROR.LoadError")))
                          End If
                          Dim profile = answer("elevationProfile").ToObject(Of List(Of ElevationProfile))()
-                         Dim data = profile.Select(Function(e) New DataPoint(e.distance, e.height)).ToList()
+                         Dim data = profile.Select(Function(sample) New DataPoint(sample.distance, sample.height)).ToList()
 
                          Dim frm As frmPerfil = Nothing
                          context.Send(Sub(state)

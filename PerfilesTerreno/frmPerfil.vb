@@ -14,9 +14,9 @@ Public Class frmPerfil
     Public Sub New()
         InitializeComponent()
         ' Hover tracking shows the height readout as the mouse moves, without a click.
-        Dim c = New PlotController
-        c.BindMouseEnter(PlotCommands.HoverTrack)
-        PlotView1.Controller = c
+        Dim controller = New PlotController
+        controller.BindMouseEnter(PlotCommands.HoverTrack)
+        PlotView1.Controller = controller
     End Sub
 
     ''' <summary>
@@ -41,27 +41,27 @@ Public Class frmPerfil
         End With
 
         If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
-            Using ostream As Stream = File.Create(SaveFileDialog1.FileName)
+            Using output As Stream = File.Create(SaveFileDialog1.FileName)
 
-                Dim oExporter As IExporter = Nothing
+                Dim exporter As IExporter = Nothing
 
                 Select Case bt.Text
                     Case "PNG"
                         ' The export uses the plot's current on-screen pixel size, so resizing the
                         ' window changes the file size.
-                        oExporter  = New OxyPlot.WindowsForms.PngExporter With {
+                        exporter = New OxyPlot.WindowsForms.PngExporter With {
                                     .Width = Me.PlotView1.Width,
                                     .Height = Me.PlotView1.Height
                         }
 
                     Case "SVG"
-                        oExporter  = New OxyPlot.SvgExporter() With {
+                        exporter = New OxyPlot.SvgExporter() With {
                                     .Width = Me.PlotView1.Width,
                                     .Height = Me.PlotView1.Height
                         }
 
                     Case "PDF"
-                        oExporter  = New OxyPlot.PdfExporter() With {
+                        exporter = New OxyPlot.PdfExporter() With {
                                     .Width = Me.PlotView1.Width,
                                     .Height = Me.PlotView1.Height
                         }
@@ -70,7 +70,7 @@ Public Class frmPerfil
                         Exit Sub
                 End Select
 
-                oExporter.Export(Me.PlotView1.Model, ostream)
+                exporter.Export(Me.PlotView1.Model, output)
             End Using
         End If
 
@@ -88,10 +88,10 @@ Public Class frmPerfil
 
         Try
 
-            Dim pm = New PlotModel()
+            Dim model = New PlotModel()
             ' Zero stroke draws a filled area with no outline, and the hover readout interpolates
             ' between points.
-            Dim s1 As AreaSeries = New AreaSeries() With {
+            Dim series As AreaSeries = New AreaSeries() With {
                                         .CanTrackerInterpolatePoints = True,
                                         .StrokeThickness = 0,
                                         .RenderInLegend = False,
@@ -99,21 +99,21 @@ Public Class frmPerfil
 
             ' Points are added in list order.
             For Each p In points
-                s1.Points.Add(p)
+                series.Points.Add(p)
             Next
-            pm.Series.Add(s1)
+            model.Series.Add(series)
 
             Dim xAxis = New LinearAxis() With {
                                   .Position = AxisPosition.Bottom,
                                   .MajorGridlineStyle = LineStyle.Dot}
-            pm.Axes.Add(xAxis)
+            model.Axes.Add(xAxis)
 
             Dim yAxis = New LinearAxis() With {
                                   .Position = AxisPosition.Left,
                                   .MajorGridlineStyle = LineStyle.Dot}
-            pm.Axes.Add(yAxis)
+            model.Axes.Add(yAxis)
 
-            Me.PlotView1.Model = pm
+            Me.PlotView1.Model = model
         Catch ex As Exception
             Throw New InvalidDataException(pLang.getText4Key("TerrainProfile.ERROR.LoadError"), ex)
         End Try
@@ -130,14 +130,14 @@ Public Class frmPerfil
             rounder = 10
         End If
 
-        Dim reminder As Double = min Mod rounder
-        If (reminder <> 0) Then
-            min = min - reminder + rounder
+        Dim remainder As Double = min Mod rounder
+        If (remainder <> 0) Then
+            min = min - remainder + rounder
         End If
 
-        reminder = max Mod rounder
-        If (reminder <> 0) Then
-            max = max - reminder + rounder
+        remainder = max Mod rounder
+        If (remainder <> 0) Then
+            max = max - remainder + rounder
         End If
     End Sub
 
