@@ -88,20 +88,20 @@ namespace LIDAR
         /// <remarks>Se ejecuta al inicializar la clase obteniendo los parámetors necesarios del fichero de configuracion</remarks>
         static private void getConfig()
         {
-            var xp =new System.Xml.XPath.XPathDocument(getConfigFilePath());
-            XPathNavigator xnav= xp.CreateNavigator();
+            var localConfig =new XPathDocument(getConfigFilePath());
+            XPathNavigator xnav= localConfig.CreateNavigator();
             xnav.MoveToRoot();
             try {
                 xnav.MoveToFirstChild();
                 //si en el fichero de configuración indica un servicio WebSource, se recogerá la URL y consumirá ese servicio como un recurso local
-                string asd = xnav.GetAttribute("WebSource", string.Empty);
+                string webSource = xnav.GetAttribute("WebSource", string.Empty);
                 // A remote settings file that cannot be read is ignored and the local file is used
                 // instead. Only the root's WebSource attribute is consulted, and only from the
                 // local file.
                 try {
-                    if (!string.IsNullOrEmpty(asd)) {
-                        var xp1 =new System.Xml.XPath.XPathDocument(asd);
-                        xnav= xp1.CreateNavigator();
+                    if (!string.IsNullOrEmpty(webSource)) {
+                        var remoteConfig =new XPathDocument(webSource);
+                        xnav= remoteConfig.CreateNavigator();
                     }
                 }
                 catch (Exception) {
@@ -112,20 +112,20 @@ namespace LIDAR
                 // That error is wrapped in a LidarException and stops the static constructor.
                 pServiceURL = xnav.SelectSingleNode("/Configuration/ServiceURL").Value;
                 //Recupera los años de la versión del PNOA Lidar cargados
-                var obj = xnav.Select("/Configuration/versions/version");
+                var versionNodes = xnav.Select("/Configuration/versions/version");
                 pAnnosLidar = new List<string>();
-                while (obj.MoveNext()) {
-                    pAnnosLidar.Add(obj.Current.Value);
+                while (versionNodes.MoveNext()) {
+                    pAnnosLidar.Add(versionNodes.Current.Value);
                 }
                 //Recupera valores del marco altimétrico
-                var obj1 = xnav.Select("/Configuration/height_values/value");
+                var heightValueNodes = xnav.Select("/Configuration/height_values/value");
                 pTiposCotas = new System.Data.DataTable();
-                pTiposCotas.Columns.Add("tipo", "".GetType());
-                pTiposCotas.Columns.Add("texto", "".GetType());
-                while (obj1.MoveNext()) {
+                pTiposCotas.Columns.Add("tipo", typeof(string));
+                pTiposCotas.Columns.Add("texto", typeof(string));
+                while (heightValueNodes.MoveNext()) {
                     System.Data.DataRow drTipo = pTiposCotas.NewRow();
-                    drTipo["tipo"] = obj1.Current.GetAttribute("z", "");
-                    drTipo["texto"] = obj1.Current.Value;
+                    drTipo["tipo"] = heightValueNodes.Current.GetAttribute("z", "");
+                    drTipo["texto"] = heightValueNodes.Current.Value;
                     pTiposCotas.Rows.Add(drTipo);
                 }
             }
@@ -152,11 +152,11 @@ namespace LIDAR
         /// <remarks>Espera que el doc. de config. se llame "config" y se encuentre en el diretorio de la aplicación.</remarks>
         public static string getConfigFilePath()
         {
-            Assembly thisApplication = Assembly.GetExecutingAssembly();
+            Assembly thisAssembly = Assembly.GetExecutingAssembly();
             // Strips the text after the last '.' in the assembly path and appends "config".
             // Example: "C:\app\Lidar.dll" becomes "C:\app\Lidar.config". A path with no dot gives
             // a split of one element, so the whole path is removed and only "config" remains.
-            return thisApplication.Location.Substring(0, thisApplication.Location.Length - thisApplication.Location.Split('.')[thisApplication.Location.Split('.').GetUpperBound(0)].Length) + "config";
+            return thisAssembly.Location.Substring(0, thisAssembly.Location.Length - thisAssembly.Location.Split('.')[thisAssembly.Location.Split('.').GetUpperBound(0)].Length) + "config";
         }
         /// <summary>
         /// Accede al servicio WCS del CNIG indicándole las coordenadas del punto
@@ -185,15 +185,15 @@ namespace LIDAR
 
             //Vemos qué cota solicita: Como tengo un dataview en memoria de las cotas posibles cargadas en el config filtro por si el atributo está presente
 
-            System.Data.DataView _TiposCotaDV = pTiposCotas.DefaultView;
+            System.Data.DataView tiposCotaDV = pTiposCotas.DefaultView;
             // Single quotes are doubled so the value stays inside the DataView filter literal. A
             // null marco is treated as an empty string, which only matches a row whose "tipo" is
             // empty.
-            _TiposCotaDV.RowFilter = "tipo = '" + (MarcoAltimetrico ?? "").Replace("'", "''") + "'";
+            tiposCotaDV.RowFilter = "tipo = '" + (MarcoAltimetrico ?? "").Replace("'", "''") + "'";
 
             // Exactly one matching row is required. Duplicate "z" values in the settings file make
             // every request for that datum fail, just like an unknown datum does.
-            if (_TiposCotaDV.Count == 1) {
+            if (tiposCotaDV.Count == 1) {
                 // The datum text is appended to the query without escaping. It is only accepted
                 // when it matches a value from the settings file.
                 ReqURL += "&z=" + MarcoAltimetrico;
@@ -205,7 +205,7 @@ namespace LIDAR
             // The filter is cleared because DefaultView belongs to the shared static table.
             // Leaving it set would narrow any later use of that view. On the throw path above,
             // this line is not reached and the filter stays set.
-            _TiposCotaDV.RowFilter = "";
+            tiposCotaDV.RowFilter = "";
                 
             //establecemos el sistema de referencia de trabajo
             switch (TipoSRS) {
@@ -294,10 +294,6 @@ namespace LIDAR
                 // ReadToEnd throws, the using blocks still close the streams.
                 using (StreamReader objSR = new StreamReader(objResponse.GetResponseStream())) {
                     string content = objSR.ReadToEnd();
-                    //cerramos streams
-                    objSR.Close();
-                    objSR.Dispose();
-                    objResponse.Close();
                     //retornamos
                     return content;
                 }
@@ -320,11 +316,10 @@ namespace LIDAR
         string pMessage;
         Exception pInnerException;
 
-        public LidarException(string Mesage, Exception InnerException) : base(Mesage, InnerException)
+        public LidarException(string message, Exception InnerException) : base(message, InnerException)
         // Constructor
         {
-            pMessage = "";
-            pMessage = Mesage;
+            pMessage = message;
             pInnerException = InnerException;
         }
 
