@@ -596,7 +596,7 @@ Public Class MapGettingFunctions
         Else
             'Y no ha dado error la descarga
             If File.Exists(ArchivoSalida) = False Then
-                DocHandlers.ShowMessage(Config.Lang.getText4Key("main.ERROR.getTile") & Chr(13) & Chr(10))
+                DocHandlers.ShowMessage(Config.Lang.getText4Key("main.ERROR.getTile") & vbCrLf)
                 DocHandlers.CancelCommands()
             Else
                 LoadTile(ActTile, ArchivoSalida)

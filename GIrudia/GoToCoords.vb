@@ -57,16 +57,16 @@ Public Class GoToCoords
             If CType(Source, TextBox).SelectionStart = 0 And Not Source.text.ToString.Contains("-") Then
                 limitTextInput = KeyChar
             Else
-                limitTextInput = Chr(0)
+                limitTextInput = vbNullChar
             End If
         ElseIf KeyChar = "."c Or KeyChar = ","c Then
             If Not Source.text.ToString.Contains(".") Then
                 limitTextInput = "."c
             Else
-                limitTextInput = Chr(0)
+                limitTextInput = vbNullChar
             End If
         Else
-            limitTextInput = Chr(0)
+            limitTextInput = vbNullChar
         End If
     End Function
 
