@@ -110,8 +110,8 @@ Module DocHandlers
             If Not IsNothing(activeGetter) AndAlso Not IsNothing(senderGetter) AndAlso activeGetter.Equals(senderGetter) Then
                 Try
                     ' Debounces view changes: each change restarts the 500 ms timer, so one
-                    ' request follows a burst of changes. timerDocument keeps the document of the first
-                    ' change in the burst.
+                    ' request follows a burst of changes. timerDocument keeps the document of the
+                    ' first change in the burst.
                     If IsNothing(tmr) Then
                         timerDocument = o
                         tmr = New Timer()

@@ -354,9 +354,9 @@ Public Class Asistant
         ' If the new map cannot be found, nothing is saved and the dialog stays open.
         If Not IsNothing(WMSMap) Then
             For Each sLayer As String In selectedLayers
-                ' Leaf tags are "Name|Style|Title|Legend|Queryable", so tagFields(0) is the name, tagFields(2)
-                ' the title, tagFields(1) the style, tagFields(3) the legend URL and tagFields(4) the queryable
-                ' flag.
+                ' Leaf tags are "Name|Style|Title|Legend|Queryable", so tagFields(0) is the name,
+                ' tagFields(2) the title, tagFields(1) the style, tagFields(3) the legend URL and
+                ' tagFields(4) the queryable flag.
                 Dim tagFields() As String = sLayer.Split("|"c)
                 WMSMap.Layers.Add(tagFields(0), tagFields(2), tagFields(1), tagFields(3), CBool(tagFields(4)))
             Next

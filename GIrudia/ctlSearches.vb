@@ -101,8 +101,9 @@ Public Class ctlSearches
             Next
             Dim RelationSel As DynamicSearches.Relation
             If NivelActual > 1 Then
-                ' Walks from the cb1 relation through the selections in cb2..cb<NivelActual>. For NivelActual = 3,
-                ' it looks up cb2's key, then cb3's key, and returns that relation.
+                ' Walks from the cb1 relation through the selections in cb2 up to the combo of
+                ' NivelActual. For NivelActual = 3, it looks up cb2's key, then cb3's key, and returns
+                ' that relation.
                 RelationSel = getSubItemByKey(2, NivelActual, MySearch.Relations(DirectCast(DirectCast(Panel1.Controls("cb1"), ComboBox).SelectedItem, cbItm).Value))
             Else
                 RelationSel = MySearch.Relations(DirectCast(DirectCast(Panel1.Controls("cb1"), ComboBox).SelectedItem, cbItm).Value)

@@ -102,8 +102,8 @@ Public Class featureInfoResponse
                 ' A layer whose root has no records adds neither a table nor a title.
                 If xmlDoc.ChildNodes(xmlDoc.ChildNodes.Count - 1).ChildNodes.Count > 0 Then
 
-                    ' TableTitles is grown before the table is added, so TableTitles(k) stays the title of
-                    ' DSInfo.Tables(k). It follows the tables, not pLayers.
+                    ' TableTitles is grown before the table is added, so TableTitles(k) stays the
+                    ' title of DSInfo.Tables(k). It follows the tables, not pLayers.
                     ReDim Preserve TableTitles(DSInfo.Tables.Count)
                     TableTitles(DSInfo.Tables.Count) = If(TypeOf Config.ActMap Is WMS, CType(Config.ActMap, WMS).Layers.GetTitle4LayerName(pLayers(i)), pLayers(i))
                     ' Columns come from the first record only. addTableRow fills values by
